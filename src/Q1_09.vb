@@ -59,7 +59,7 @@ Public Class Q1_09
             Dim backupPdfPath2 As String = System.IO.Path.Combine(backupPath, "ｲｷﾞﾘｽ語学留学.pdf")
             ' Once the exam has ended, the PDF stays where it is and is removed later by
             ' AfterClose.
-            If My.Forms.velrovikExam.ExamEnd = False Then
+            If My.Forms.fomExam.ExamEnd = False Then
                 If System.IO.File.Exists(pdfPath) Then
                     If System.IO.File.Exists(backupPdfPath) Then
                         ' The old backup is deleted first because File.Copy without overwrite

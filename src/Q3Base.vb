@@ -2,7 +2,7 @@ Imports System.IO
 
 Public Class Q3Base
     Inherits clsExcelQuest
-    Private _velrovikStartMenu As velrovikStartMenu = velrovikStartMenu
+    Private _fomStartMenu As fomStartMenu = fomStartMenu
     Private _TmpInternetExplorerTypedUrls As New clsOfficeQuest.InternetExplorerTypedURLs
     Public Overrides Sub BeforeProject(isTask As Boolean)
         Dim newFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "settingBackup", GetBackupTime())

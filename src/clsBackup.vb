@@ -137,21 +137,21 @@ Public Class clsBackup
     ''' <summary>
     ''' バックアップファイルを読み込む
     ''' </summary>
-    ''' <returns>レビューモード（失敗の場合、velrovikExam.ReviewModes.Noneを返す）</returns>
+    ''' <returns>レビューモード（失敗の場合、fomExam.ReviewModes.Noneを返す）</returns>
     ''' <remarks></remarks>
-    Public Function ReadBackupReviewModeXml() As velrovikExam.ReviewModes
-        If IsNothing(xmlDoc) Then Return velrovikExam.ReviewModes.None
+    Public Function ReadBackupReviewModeXml() As fomExam.ReviewModes
+        If IsNothing(xmlDoc) Then Return fomExam.ReviewModes.None
 
         Try
             Dim rootNode As XmlNode = clsXml.GetRootNode(xmlDoc)
             ' WriteBackupXml stores the enum as its integer text. A missing attribute or a
             ' non-numeric value raises an exception that is not an XmlException, so it is not
             ' caught here.
-            Return CType(CInt(rootNode.Item("questContainer").Attributes.ItemOf("reviewMode").Value), velrovikExam.ReviewModes)
+            Return CType(CInt(rootNode.Item("questContainer").Attributes.ItemOf("reviewMode").Value), fomExam.ReviewModes)
         Catch ex As XmlException
             logger.Error(ex.ToString)
         End Try
-        Return velrovikExam.ReviewModes.None
+        Return fomExam.ReviewModes.None
     End Function
 
     ''' <summary>
@@ -199,7 +199,7 @@ Public Class clsBackup
     ''' <param name="questContainerIndex">問題データコンテナ番号</param>
     ''' <returns>書き込み成功の場合、Trueを返す。</returns>
     ''' <remarks></remarks>
-    Public Function WriteBackupXml(exam As clsExam, questContainerList As List(Of clsExamQuestContainer), reviewMode As velrovikExam.ReviewModes, questContainerIndex As Integer) As Boolean
+    Public Function WriteBackupXml(exam As clsExam, questContainerList As List(Of clsExamQuestContainer), reviewMode As fomExam.ReviewModes, questContainerIndex As Integer) As Boolean
         Dim sts As Boolean = True
         If IsNothing(xmlDoc) Then Return False
 
