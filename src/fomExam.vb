@@ -21,7 +21,7 @@ Public Class fomExam
     Public ExamTimer As clsExamTimer
     Public ResultForm As fomResult
 
-    Private _App As clsOfficeWindow
+    Friend _App As clsOfficeWindow
     Private _StudyPath As String
     ' Every task object of the session, in the order their BeforeOpen ran.
     Private _Quests As New List(Of clsOfficeQuest)
