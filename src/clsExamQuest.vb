@@ -8,4 +8,13 @@ Public Class clsExamQuest
     Public Property Text As String = ""
     Public Property IsMarked As Boolean
     Public Property IsRight As Boolean
+
+    ''' <summary>
+    ''' 採点クラス名（例: MOS365.Q1_06）
+    ''' </summary>
+    Public ReadOnly Property ClassName As String
+        Get
+            Return String.Format("MOS365.Q{0}_{1:00}", ExamNo, QuestNo)
+        End Get
+    End Property
 End Class
