@@ -40,8 +40,8 @@ Public Class Q1_17
             End If
             Dim sheetDirectory As String = GetSheetXmlPath(writeExcelXMLPath, "売上一覧")
             ' Only table1.xml is read. If it is absent, the sheet XML is used instead.
-            If System.IO.File.Exists(IO.Path.Combine(writeExcelXMLPath, "xl\tables\table1.xml")) Then
-                xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(writeExcelXMLPath, "xl\tables\table1.xml")))
+            If System.IO.File.Exists(IO.Path.Combine(writeExcelXMLPath, "xl", "tables", "table1.xml")) Then
+                xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(writeExcelXMLPath, "xl", "tables", "table1.xml")))
             Else
                 ' If neither file exists, the document stays empty, no nodes are found, and the
                 ' task fails.

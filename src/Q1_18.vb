@@ -136,7 +136,7 @@ Public Class Q1_18
 
             ' fileName is used as a folder, and chart1.xml is read from the xl\charts folder
             ' beneath it.
-            Dim document = My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(fileName, "xl\charts\chart1.xml"))
+            Dim document = My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(fileName, "xl", "charts", "chart1.xml"))
             xmlDoc.LoadXml(document)
             ' Only the first matching series' category cache is checked.
             Dim xmlNodes As System.Xml.XmlNodeList = xmlDoc.SelectNodes("//c:plotArea/c:pieChart/c:ser/c:cat/c:strRef/c:strCache", xmlNsMgr)

@@ -56,7 +56,7 @@ Public Class Q1_22
                 End If
 
                 ' Assumes the package part sheetN.xml matches the sheet at position N.
-                xmldoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(wkdir, "xl\worksheets\sheet" & sheet_no & ".xml")))
+                xmldoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(wkdir, "xl", "worksheets", "sheet" & sheet_no & ".xml")))
                 Dim pagbreakPreview As Boolean = False
                 Dim sheetview_element As Xml.XmlNodeList = xmldoc.DocumentElement.GetElementsByTagName("sheetViews")
                 For cnt As Integer = 0 To sheetview_element.Item(0).ChildNodes.Count - 1

@@ -60,10 +60,10 @@ Public Class Q1_23
                 End If
 
 
-                namexml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(wkdir, "xl\workbook.xml")))
+                namexml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(wkdir, "xl", "workbook.xml")))
                 ' Only the first chartEx part is read, so the chart must be stored as
                 ' chartEx1.xml.
-                chartxml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(wkdir, "xl\charts\chartEx1.xml")))
+                chartxml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(wkdir, "xl", "charts", "chartEx1.xml")))
                 Dim NameNode As Xml.XmlElement = namexml.DocumentElement
                 Dim chartNode As Xml.XmlElement = chartxml.DocumentElement
                 Dim definedNames As Xml.XmlNodeList = NameNode.GetElementsByTagName("definedNames")

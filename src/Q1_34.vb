@@ -47,7 +47,7 @@ Public Class Q1_34
                 If xmlSpace.Length > 0 Then
                     ' The part name follows the sheet position, e.g. the third sheet is read from
                     ' sheet3.xml.
-                    xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(xmlSpace, "xl\worksheets\sheet" & intSheetNum1 & ".xml")))
+                    xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(Path.Combine(xmlSpace, "xl", "worksheets", "sheet" & intSheetNum1 & ".xml")))
                     attr = False
                     XmlElm = xmlDoc.DocumentElement.GetElementsByTagName("sheetViews")
                     ' Every sheet view must have view="pageLayout". A view without the attribute,

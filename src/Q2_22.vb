@@ -35,7 +35,7 @@ Public Class Q2_22
                 ' interop, and the part name chart2.xml is fixed.
                 xmlTempLocation = clsExcelQuest.WriteExcelXML(_Excel.App)
                 If xmlTempLocation.Length > 0 Then
-                    oXml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xmlTempLocation, "xl\charts\chart2.xml")))
+                    oXml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xmlTempLocation, "xl", "charts", "chart2.xml")))
                     '項目
                     Dim nodes1 As System.Xml.XmlNodeList = oXml.SelectNodes("//c:plotArea/c:barChart/c:ser/c:cat/c:strRef/c:strCache", nsmgr)
                     If nodes1.Count > 0 Then

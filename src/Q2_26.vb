@@ -29,8 +29,8 @@ Public Class Q2_26
                     ' table2.xml is preferred and the path from GetSheetXmlPath is the fallback.
                     ' If neither exists oXml stays empty, no nodes match, and the interop check
                     ' below is used.
-                    If System.IO.File.Exists(System.IO.Path.Combine(xmlTempLocation, "xl\tables\table2.xml")) Then
-                        oXml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xmlTempLocation, "xl\tables\table2.xml")))
+                    If System.IO.File.Exists(System.IO.Path.Combine(xmlTempLocation, "xl", "tables", "table2.xml")) Then
+                        oXml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xmlTempLocation, "xl", "tables", "table2.xml")))
                     ElseIf System.IO.File.Exists(System.IO.Path.Combine(xmlTempLocation, "xl", tableXmlPath)) Then
                         oXml.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xmlTempLocation, "xl", tableXmlPath)))
                     End If

@@ -48,7 +48,7 @@ Public Class Q3_11
 
                 ' Only xl\charts\chart1.xml is read. The sheet found above does not pick which
                 ' chart is checked.
-                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(path, "xl\charts\chart1.xml")))
+                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(path, "xl", "charts", "chart1.xml")))
                 ' Only line-chart series inside the plot area are matched. Series of other chart
                 ' types are not counted.
                 Dim serList As Xml.XmlNodeList = xmlDocument.SelectNodes("//c:plotArea/c:lineChart/c:ser/c:tx/c:strRef/c:strCache", xmlNamespaceManager)

@@ -39,7 +39,7 @@ Public Class Q3_23
             ' An empty path returns False at once and skips the object-model checks. The Finally
             ' block still runs DeleteExcelXML.
             If xmlPath.Length > 0 Then
-                xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlPath, "xl\worksheets\sheet1.xml")))
+                xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlPath, "xl", "worksheets", "sheet1.xml")))
                 Dim newNode = xmlDoc.DocumentElement.GetElementsByTagName("pageSetup")
                 ' Every child node of the first pageSetup element must carry scale="95". With no
                 ' child nodes nothing is added here. If pageSetup is absent, Item(0) is Nothing

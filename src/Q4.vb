@@ -147,7 +147,7 @@ Public Class Q4_02
 
                     ' The part xl\worksheets\sheet1.xml is always read, whichever index
                     ' findSheetNumber returned.
-                    xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xml, "xl\worksheets\sheet1.xml")))
+                    xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xml, "xl", "worksheets", "sheet1.xml")))
                     Dim Root As System.Xml.XmlElement = xmlDoc.DocumentElement
                     ' GetElementsByTagName matches the qualified name, so these lookups depend
                     ' on the saved file using the x14 prefix.

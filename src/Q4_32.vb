@@ -54,7 +54,7 @@ Public Class Q4_32
 
                 ' The part sheetN.xml is chosen by the sheet's position, which relies on part
                 ' numbering following sheet order.
-                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(tmpPath, "xl\worksheets\sheet" & tmpSheetNo & ".xml")))
+                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(tmpPath, "xl", "worksheets", "sheet" & tmpSheetNo & ".xml")))
 
                 xpathConditionalFormattings = xmlDocument.SelectNodes("//xl:conditionalFormatting", xmlNameSpaceManager)
 

@@ -45,8 +45,8 @@ Public Class Q4_34
 
             ' A table keeps its autofilter in its own table part, so table1.xml is tried before
             ' the sheet part. If neither file exists, the document stays empty and marking fails.
-            If IO.File.Exists(IO.Path.Combine(tmpPath, "xl\tables\table1.xml")) Then
-                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(tmpPath, "xl\tables\table1.xml")))
+            If IO.File.Exists(IO.Path.Combine(tmpPath, "xl", "tables", "table1.xml")) Then
+                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(tmpPath, "xl", "tables", "table1.xml")))
             ElseIf IO.File.Exists(IO.Path.Combine(tmpPath, "xl", tmpSheetName)) Then
                 xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(tmpPath, "xl", tmpSheetName)))
 

@@ -86,7 +86,7 @@ Public Class Q5_29
                 End If
 
                 ' Only chart1.xml is read, the first chart part in the package.
-                xml1.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(path, "xl\charts\chart1.xml")))
+                xml1.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(path, "xl", "charts", "chart1.xml")))
                 ' This is the category cache of the first line series. It has no entries if the
                 ' categories are numbers rather than text.
                 Dim nodes As Xml.XmlNodeList = xml1.SelectNodes("//c:plotArea/c:lineChart/c:ser/c:cat/c:strRef/c:strCache", manager)

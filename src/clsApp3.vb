@@ -38,7 +38,7 @@ Public Class Q3_17
                 If dir.Length <= 0 Then Return False
                 ' The worksheet part is chosen by the position that findSheetNumber returns. For
                 ' example, position 2 reads xl\worksheets\sheet2.xml.
-                xml.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(dir, "xl\worksheets\sheet" & number1 & ".xml")))
+                xml.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(dir, "xl", "worksheets", "sheet" & number1 & ".xml")))
 
                 Dim conditionalFormattings As System.Xml.XmlNodeList = xml.SelectNodes("//xl:conditionalFormatting", nsMgr)
                 Dim rangeCnt As Integer = 0

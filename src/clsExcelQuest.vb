@@ -612,7 +612,7 @@ Public MustInherit Class clsExcelQuest
 
             ' Entry names are decoded as Shift_JIS. Existing files from an earlier unpack are
             ' overwritten.
-            Using zipFile As ZipFile = ZipFile.Read(tempFilePath, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using zipFile As ZipFile = ZipFile.Read(tempFilePath, New ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                 zipFile.ExtractExistingFile = ExtractExistingFileAction.OverwriteSilently
                 zipFile.ExtractAll(temFolderPath)
             End Using
@@ -818,7 +818,7 @@ Public MustInherit Class clsExcelQuest
             clsXml.AddNamespace(nsManager)
             nsManager.AddNamespace("xl", "http://schemas.openxmlformats.org/spreadsheetml/2006/main")
 
-            xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(excelXmlPath, "xl\workbook.xml")))
+            xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(excelXmlPath, "xl", "workbook.xml")))
 
             ' The sheet name goes into the XPath between single quotes. A name containing an
             ' apostrophe makes the query invalid, and the catch then returns "".
@@ -834,7 +834,7 @@ Public MustInherit Class clsExcelQuest
 
                     ' The same XmlDocument is reloaded with the relationships part. The sheet node
                     ' found above is not used after this point.
-                    xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(excelXmlPath, "xl\_rels\workbook.xml.rels")))
+                    xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(excelXmlPath, "xl", "_rels", "workbook.xml.rels")))
 
                     For Each rootNode As XmlNode In xmlDoc.SelectNodes("/", nsManager)
 

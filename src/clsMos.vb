@@ -65,17 +65,17 @@ Public Class clsMos
     ''' <summary>
     ''' 履歴フォルダ名
     ''' </summary>
-    Public Shared ReadOnly HistoryFolderName As String = "VELROVIK Shuppan History\MOS 365-Excel"
+    Public Shared ReadOnly HistoryFolderName As String = IO.Path.Combine("VELROVIK Shuppan History", "MOS 365-Excel")
 
     ''' <summary>
     ''' 認証フォルダ名
     ''' </summary>
-    Public Shared ReadOnly AuthFolderName As String = "VELROVIK Shuppan Auth\MOS 365-Excel"
+    Public Shared ReadOnly AuthFolderName As String = IO.Path.Combine("VELROVIK Shuppan Auth", "MOS 365-Excel")
 
     ''' <summary>
     ''' プロファイルフォルダ名
     ''' </summary>
-    Public Shared ReadOnly ProfilesFolderName As String = "VELROVIK Shuppan Profiles\MOS 365-Excel"
+    Public Shared ReadOnly ProfilesFolderName As String = IO.Path.Combine("VELROVIK Shuppan Profiles", "MOS 365-Excel")
 
     ''' <summary>
     ''' スタディドキュメントフォルダ名
