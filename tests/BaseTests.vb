@@ -6,13 +6,8 @@ Imports Microsoft.Win32
 ''' </summary>
 Public Class BaseTests
     Implements IDisposable
-    Private Shared ReadOnly _Home As String = Path.Combine(Path.GetTempPath(), "MOS365.Tests." & Guid.NewGuid().ToString("N"))
+    Private Shared ReadOnly _Home As String = TestHelpers.Home
     Private Const _TestKey As String = "Software\MOS365.Tests"
-
-    Shared Sub New()
-        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Path.Combine(_Home, "Desktop"))
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(_Home, "AppData"))
-    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Directory.Exists(_Home) Then Directory.Delete(_Home, True)

@@ -2,6 +2,8 @@
 ''' The exam model: data files, the random exam and the backup of an exam in progress.
 ''' </summary>
 Public Class ExamModelTests
+    Private ReadOnly _Study As String = StudyPath()
+
 
     <Fact>
     Public Sub EveryExamLoadsFromItsDataFilesWithItsTaskClasses()
