@@ -10,7 +10,10 @@ Public Class BaseTests
     Private Const _TestKey As String = "Software\MOS365.Tests"
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Directory.Exists(_Home) Then Directory.Delete(_Home, True)
+        ' The history folder under AppData stays: the program makes it once, when its paths are first read.
+        For Each folder As String In If(Directory.Exists(_Home), Directory.GetDirectories(_Home), {})
+            If Path.GetFileName(folder) <> "AppData" Then Directory.Delete(folder, True)
+        Next
     End Sub
 
     <Fact>
