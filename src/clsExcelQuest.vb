@@ -520,9 +520,9 @@ Public MustInherit Class clsExcelQuest
             myres.AddResult(True)
         ElseIf IsDBNull(object1) Or IsDBNull(object2) Then
             myres.AddResult(False)
-        ElseIf (isHasType1 And isHasType2) Then
+        ElseIf Not (isHasType1 Or isHasType2) Then
             myres.AddResult(True)
-        ElseIf (isHasType1 Or isHasType2) Then
+        ElseIf Not (isHasType1 And isHasType2) Then
             'オブジェクトはあるけれどもタイプがない時
             myres.AddResult(False)
         Else
