@@ -839,8 +839,9 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property BottomMargin As Double = 54
         Public Property LeftMargin As Double = 50.4
         Public Property RightMargin As Double = 50.4
-        Public Property HeaderMargin As Double = 21.6
-        Public Property FooterMargin As Double = 21.6
+        ''' <summary>Excel's default 0.3 inch, read in points as Excel gives it (0.3 * 72, not 21.6).</summary>
+        Public Property HeaderMargin As Double = 0.3 * 72
+        Public Property FooterMargin As Double = 0.3 * 72
         Public Property LeftHeader As String = ""
         Public Property CenterHeader As String = ""
         Public Property RightHeader As String = ""
