@@ -145,9 +145,8 @@ Public Class Q4_02
                     '4.折れ線グラフ
                     result.AddResult(sparkline.Type = Excel.XlSparkType.xlSparkLine)
 
-                    ' The part xl\worksheets\sheet1.xml is always read, whichever index
-                    ' findSheetNumber returned.
-                    xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xml, "xl", "worksheets", "sheet1.xml")))
+                    ' The part sheetN.xml of 集計's position is read.
+                    xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(xml, "xl", "worksheets", "sheet" & sheetNum & ".xml")))
                     Dim Root As System.Xml.XmlElement = xmlDoc.DocumentElement
                     ' GetElementsByTagName matches the qualified name, so these lookups depend
                     ' on the saved file using the x14 prefix.

@@ -37,9 +37,8 @@ Public Class Q4_07
                             objResult.AddResult(CInt(objFont.Color) = 0)
                             objResult.AddResult(objFont.FontStyle.ToString = "太字")
                         Else
-                            ' This tests B4 on every data row, so a hyperlink in B4 skips the font
-                            ' colour check for all of rows 4 to 23.
-                            If objSheet.Range("B4").Hyperlinks.Count = 0 Then
+                            ' A row whose B cell holds a hyperlink skips the font colour check.
+                            If objSheet.Range("B" & CStr(iRow)).Hyperlinks.Count = 0 Then
                                 objResult.AddResult(CInt(objFont.Color) = 0)
                             End If
                             objResult.AddResult(objFont.FontStyle.ToString = "標準")

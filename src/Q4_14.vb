@@ -44,6 +44,8 @@ Public Class Q4_14
                         formulaString = "=SORT\(H4:H7,[1]*,[1]*\)"
                     Case 3
                         formulaString = "=SORT\(H4:H7,[1]*,[1]*,(|0|FALSE)\)"
+                    Case Else
+                        result.AddResult(False)
                 End Select
 
                 result.AddResult(System.Text.RegularExpressions.Regex.IsMatch(formu, formulaString))

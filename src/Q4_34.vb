@@ -41,7 +41,7 @@ Public Class Q4_34
 
                 Return False
             End If
-            tmpSheetName = GetSheetXmlPath(tmpPath, "炊飯器")
+            tmpSheetName = GetSheetXmlPath(tmpPath, "商品一覧")
 
             ' A table keeps its autofilter in its own table part, so table1.xml is tried before
             ' the sheet part. If neither file exists, the document stays empty and marking fails.
