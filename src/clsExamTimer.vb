@@ -133,9 +133,9 @@ Public Class clsExamTimer
         mm = Fix(Math.Abs(surplusMin) / 60)
         ss = CLng(Math.Abs(surplusMin) Mod 60)
 
-        ' And binds tighter than Or. Both formats are ten characters wide, so the label keeps its
-        ' width when the minus sign appears.
-        If allSec >= 0 Or mm = 0 And ss = 0 Then
+        ' Both formats are ten characters wide, so the label keeps its width when the minus sign
+        ' appears.
+        If allSec >= 0 Then
             GetTimeString = String.Format(" {0:00}:{1:00}:{2:00} ", hh, mm, ss)
         Else
             GetTimeString = String.Format("-{0:00}:{1:00}:{2:00} ", hh, mm, ss)

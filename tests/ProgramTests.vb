@@ -122,6 +122,17 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Sub TheCountdownShowsTheTimeLeftThenTheTimeOver()
+        Dim timer As New clsExamTimer(False)
+        timer.Start()
+        timer.UseTime = New DateTime(60L * 10000000)
+        Assert.Equal(" 00:49:00 ", timer.GetTimeString())
+        timer.UseTime = New DateTime(6600L * 10000000)
+        Assert.Equal("-01:00:00 ", timer.GetTimeString())
+        Assert.True(timer.IsTimeOver)
+    End Sub
+
+    <Fact>
     Sub AnEmptyChoiceIsRefusedWithAMessage()
         _Menu.Show()
         Assert.Equal({"試験を選択してください。"}, AnswerMessages(Sub() _Menu.btnExam.PerformClick()))
