@@ -4,7 +4,7 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 ''' <summary>
 ''' Grades a sparkline task: the month header row, then one column sparkline group whose vertical
-''' axis uses a single scale.
+''' axis is the same for all sparklines.
 ''' </summary>
 Public Class Q3_02
     Inherits Q3Base
@@ -47,10 +47,10 @@ Public Class Q3_02
                     If workSheet.Range("C3").Text = "4月" Then result.AddResult(sparkGroup.Location.Address = "$P$4:$P$9")
                     If workSheet.Range("C3").Text = "4月" Then result.AddResult(sparkGroup.SourceData = "C4:N9")
                     result.AddResult(sparkGroup.Type = Excel.XlSparkType.xlSparkColumn)
-                    ' With both minimum and maximum set to a single scale type, all sparklines in
+                    ' With both minimum and maximum set to the group scale type, all sparklines in
                     ' the group share one vertical axis.
-                    result.AddResult(sparkGroup.Axes.Vertical.MinScaleType = Excel.XlSparkScale.xlSparkScaleSingle)
-                    result.AddResult(sparkGroup.Axes.Vertical.MaxScaleType = Excel.XlSparkScale.xlSparkScaleSingle)
+                    result.AddResult(sparkGroup.Axes.Vertical.MinScaleType = Excel.XlSparkScale.xlSparkScaleGroup)
+                    result.AddResult(sparkGroup.Axes.Vertical.MaxScaleType = Excel.XlSparkScale.xlSparkScaleGroup)
                 Else
                     result.AddResult(False)
                 End If

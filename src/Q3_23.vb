@@ -39,19 +39,16 @@ Public Class Q3_23
             ' An empty path returns False at once and skips the object-model checks. The Finally
             ' block still runs DeleteExcelXML.
             If xmlPath.Length > 0 Then
-                xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlPath, "xl", "worksheets", "sheet1.xml")))
+                xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlPath, "xl", GetSheetXmlPath(xmlPath, "申込確認書"))))
                 Dim newNode = xmlDoc.DocumentElement.GetElementsByTagName("pageSetup")
-                ' Every child node of the first pageSetup element must carry scale="95". With no
-                ' child nodes nothing is added here. If pageSetup is absent, Item(0) is Nothing
-                ' and the Catch adds False.
-                For i = 0 To newNode.Item(0).ChildNodes.Count - 1
-                    If newNode.Item(0).ChildNodes(i).Attributes.Item("scale").Value = "95" Then
-                        isXmlValid = True
-                    Else
-                        isXmlValid = False
-                    End If
-                    res.AddResult(isXmlValid)
-                Next
+                ' The first pageSetup element must carry scale="95". If pageSetup or its scale
+                ' attribute is absent, the read throws and the Catch adds False.
+                If newNode.Item(0).Attributes("scale").Value = "95" Then
+                    isXmlValid = True
+                Else
+                    isXmlValid = False
+                End If
+                res.AddResult(isXmlValid)
             Else
                 Return False
             End If
@@ -105,10 +102,10 @@ Public Class Q3_23
                         res.AddResult(setup.Orientation = XlPageOrientation.xlPortrait)
                         ' No vertical or horizontal page break may remain on the sheet.
                         res.AddResult(vBreaks.Count = 0 And hBreaks.Count = 0)
-                        ' A PrintArea of Nothing counts as passing. Otherwise the area must start
-                        ' at A1 or B1 and end at F38 or G38, written with relative or absolute
-                        ' references.
-                        If Not IsNothing(setup.PrintArea) Then
+                        ' No print area ("", as Excel reads it when none is set) counts as passing.
+                        ' Otherwise the area must start at A1 or B1 and end at F38 or G38, written
+                        ' with relative or absolute references.
+                        If setup.PrintArea <> "" Then
                             res.AddResult(setup.PrintArea = "A1:G38" _
                                                         OrElse setup.PrintArea = "$A$1:$G$38" _
                                                         OrElse setup.PrintArea = "A1:F38" _
