@@ -25,11 +25,21 @@ Namespace MOS365
             If names.Count = 0 Then Throw New NotSupportedException(query)
             Dim list As New List(Of WmiProcess)
             For Each p As Diagnostics.Process In Diagnostics.Process.GetProcesses()
-                If names.Any(Function(n) String.Equals(p.ProcessName & ".exe", n, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(p.ProcessName, n, StringComparison.OrdinalIgnoreCase)) Then
+                Dim name As String = ProcessNameOf(p)
+                If names.Any(Function(n) String.Equals(name & ".exe", n, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(name, n, StringComparison.OrdinalIgnoreCase)) Then
                     list.Add(New WmiProcess(p))
                 End If
             Next
             Return list
+        End Function
+
+        ''' <summary>The process's name, or "" when it exited after the list was taken (reading it then throws).</summary>
+        Private Shared Function ProcessNameOf(ByVal p As Diagnostics.Process) As String
+            Try
+                Return p.ProcessName
+            Catch ex As InvalidOperationException
+                Return ""
+            End Try
         End Function
     End Class
 
