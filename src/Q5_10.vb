@@ -67,13 +67,14 @@ Public Class Q5_10 : Inherits Q5Base
 
                     ' idx is reused here as the loop counter. The name 作成日 must refer to
                     ' "=売上集計!$F$2", and only the first match is checked. If no such name exists,
-                    ' no result is added for it.
+                    ' the loop ends with idx past the last name, and the task fails.
                     For idx = 1 To .Names.Count
                         If .Names.Item(idx).NameLocal = "作成日" Then
                             result.AddResult(.Names.Item(idx).Value = "=売上集計!$F$2")
                             Exit For
                         End If
                     Next
+                    result.AddResult(idx <= .Names.Count)
                 End With
             Else
                 result.AddResult(False)

@@ -48,7 +48,7 @@ Public Class Q5_29
                 ' ②グラフの種類を「折れ線」とする。
                 result.AddResult(chart.ChartType = Microsoft.Office.Interop.Excel.XlChartType.xlLine)
                 ' ③グラフタイトルは設定せず、非表示とする。
-                result.AddResult(chart.HasTitle)
+                result.AddResult(Not chart.HasTitle)
                 ' ④グラフスタイル227を適用する。
                 result.AddResult(CInt(chart.ChartStyle) = 227)
                 ' ⑤グラフ凡例をグラフの下に表示する。
