@@ -25,7 +25,13 @@ Namespace MOS365
             If names.Count = 0 Then Throw New NotSupportedException(query)
             Dim list As New List(Of WmiProcess)
             For Each p As Diagnostics.Process In Diagnostics.Process.GetProcesses()
-                If names.Any(Function(n) String.Equals(p.ProcessName & ".exe", n, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(p.ProcessName, n, StringComparison.OrdinalIgnoreCase)) Then
+                Dim name As String
+                Try
+                    name = p.ProcessName
+                Catch ex As InvalidOperationException
+                    Continue For ' it ended meanwhile: no longer running, as WMI would not list it
+                End Try
+                If names.Any(Function(n) String.Equals(name & ".exe", n, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(name, n, StringComparison.OrdinalIgnoreCase)) Then
                     list.Add(New WmiProcess(p))
                 End If
             Next
