@@ -200,8 +200,7 @@ Public Class Q1_20
                         ' Splitting on commas puts TEXTJOIN's ignore_empty argument at index 1 for
                         ' both delimiter forms: =TEXTJOIN(,1,... and =TEXTJOIN("",1,... both give
                         ' "1". If a row's formula has no comma, index 1 throws and the Catch fails
-                        ' the whole task. If a row's argument differs from E4's, no result is
-                        ' added and the loop moves on.
+                        ' the whole task. A row whose argument differs from E4's fails.
                         If aE4Formula(1) = aEiFormula(1) Then
 
                             ' These patterns accept any digit string as ignore_empty, such as 1 or
@@ -285,6 +284,8 @@ Public Class Q1_20
                                     Exit Do
                                 End If
                             End If
+                        Else
+                            result.AddResult(False)
                         End If
                     Else
                         ' If E4 matches none of the forms, every row gets a failing result. There

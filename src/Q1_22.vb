@@ -40,7 +40,7 @@ Public Class Q1_22
                 ' Both break collections must be empty. The print area may include or skip column
                 ' A, in relative or absolute form.
                 If pbreak_v.Count = 0 And pbreak_h.Count = 0 Then
-                    If Not IsNothing(pageSetup.PrintArea) Then
+                    If pageSetup.PrintArea <> "" Then
                         ret.AddResult(pageSetup.PrintArea = "A1:J35" OrElse
                                       pageSetup.PrintArea = "$A$1:$J$35" OrElse
                                       pageSetup.PrintArea = "B1:J35" OrElse
