@@ -25,21 +25,17 @@ Namespace MOS365
             If names.Count = 0 Then Throw New NotSupportedException(query)
             Dim list As New List(Of WmiProcess)
             For Each p As Diagnostics.Process In Diagnostics.Process.GetProcesses()
-                Dim name As String = ProcessNameOf(p)
+                Dim name As String
+                Try
+                    name = p.ProcessName
+                Catch ex As InvalidOperationException
+                    Continue For ' it ended meanwhile: no longer running, as WMI would not list it
+                End Try
                 If names.Any(Function(n) String.Equals(name & ".exe", n, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(name, n, StringComparison.OrdinalIgnoreCase)) Then
                     list.Add(New WmiProcess(p))
                 End If
             Next
             Return list
-        End Function
-
-        ''' <summary>The process's name, or "" when it exited after the list was taken (reading it then throws).</summary>
-        Private Shared Function ProcessNameOf(ByVal p As Diagnostics.Process) As String
-            Try
-                Return p.ProcessName
-            Catch ex As InvalidOperationException
-                Return ""
-            End Try
         End Function
     End Class
 
