@@ -8,27 +8,6 @@ Imports UglyToad.PdfPig
 Public Class MarkingExam1Tests
     Private Const XlMain As String = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
 
-    Private Shared Function AddSheet(ByVal wb As Workbook, ByVal name As String) As Worksheet
-        Dim ws As Worksheet = If(wb.Sheets.Count = 0, wb.Sheets.Add(), wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count)))
-        ws.Name = name
-        Return ws
-    End Function
-
-    ''' <summary>
-    ''' A saved workbook file holding only the given parts, for the tasks that read its XML.
-    ''' </summary>
-    Private Shared Function SavedBook(ByVal parts As Dictionary(Of String, String)) As String
-        Dim file As String = Path.Combine(Home, "saved.xlsx")
-        StudyPath()
-        Using zip As New Ionic.Zip.ZipFile()
-            For Each part In parts
-                zip.AddEntry(part.Key, part.Value, Text.Encoding.UTF8)
-            Next
-            zip.Save(file)
-        End Using
-        Return file
-    End Function
-
     <Theory>
     <InlineData(0, True)>
     <InlineData(1, False)>
@@ -95,8 +74,7 @@ Public Class MarkingExam1Tests
     <InlineData("", True, "pageBreakPreview", False)>
     <InlineData("", False, "pageLayout", False)>
     Public Sub PageBreakPreviewWithoutBreaks(ByVal printArea As String, ByVal withBreak As Boolean, ByVal view As String, ByVal expected As Boolean)
-        Dim saved As String = SavedBook(New Dictionary(Of String, String) From {
-            {"xl/worksheets/sheet1.xml", "<worksheet xmlns=""" & XlMain & """><sheetViews><sheetView view=""" & view & """ workbookViewId=""0""/></sheetViews></worksheet>"}})
+        Dim saved As String = Xlsx("xl/worksheets/sheet1.xml", "<worksheet xmlns=""" & XlMain & """><sheetViews><sheetView view=""" & view & """ workbookViewId=""0""/></sheetViews></worksheet>")
         Assert.Equal(expected, MarkTask(1, 22, Sub(wb)
                                                    Dim ws = AddSheet(wb, "利用状況")
                                                    ws.PageSetup.PrintArea = printArea
@@ -115,15 +93,15 @@ Public Class MarkingExam1Tests
     Public Sub FilterIsReadFromTheSavedWorkbook(ByVal inTable As Boolean, ByVal op As String, ByVal expected As Boolean)
         Dim filter As String = "<autoFilter ref=""A3:F20""><filterColumn colId=""1""><filters><filter val=""秋葉原""/></filters></filterColumn>" &
             "<filterColumn colId=""4""><customFilters><customFilter operator=""" & op & """ val=""30000""/></customFilters></filterColumn></autoFilter>"
-        Dim parts As New Dictionary(Of String, String)
+        Dim parts As New List(Of String)
         If inTable Then
-            parts.Add("xl/tables/table1.xml", "<table xmlns=""" & XlMain & """>" & filter & "</table>")
+            parts.AddRange({"xl/tables/table1.xml", "<table xmlns=""" & XlMain & """>" & filter & "</table>"})
         Else
-            parts.Add("xl/workbook.xml", "<workbook xmlns=""" & XlMain & """ xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships""><sheets><sheet name=""売上一覧"" sheetId=""1"" r:id=""rId1""/></sheets></workbook>")
-            parts.Add("xl/_rels/workbook.xml.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""worksheet"" Target=""worksheets/sheet2.xml""/></Relationships>")
-            parts.Add("xl/worksheets/sheet2.xml", "<worksheet xmlns=""" & XlMain & """>" & filter & "</worksheet>")
+            parts.AddRange({"xl/workbook.xml", "<workbook xmlns=""" & XlMain & """ xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships""><sheets><sheet name=""売上一覧"" sheetId=""1"" r:id=""rId1""/></sheets></workbook>"})
+            parts.AddRange({"xl/_rels/workbook.xml.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""worksheet"" Target=""worksheets/sheet2.xml""/></Relationships>"})
+            parts.AddRange({"xl/worksheets/sheet2.xml", "<worksheet xmlns=""" & XlMain & """>" & filter & "</worksheet>"})
         End If
-        Assert.Equal(expected, MarkTask(1, 17, Sub(wb) AddSheet(wb, "売上一覧"), sourceFile:=SavedBook(parts)))
+        Assert.Equal(expected, MarkTask(1, 17, Sub(wb) AddSheet(wb, "売上一覧"), sourceFile:=Xlsx(parts.ToArray())))
     End Sub
 
     ''' <summary>

@@ -11,24 +11,6 @@ Public Class MarkingExam2Tests
         Directory.Delete(StudyPath(), True)
     End Sub
 
-    Private Shared Function AddSheet(ByVal wb As Workbook, ByVal name As String) As Worksheet
-        Dim ws As Worksheet = If(wb.Sheets.Count = 0, wb.Sheets.Add(), wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count)))
-        ws.Name = name
-        Return ws
-    End Function
-
-    ''' <summary>A workbook file holding the given parts (name, XML, name, XML...).</summary>
-    Private Shared Function Xlsx(ParamArray parts As String()) As String
-        Dim file As String = Path.Combine(StudyPath(), Guid.NewGuid().ToString("N") & ".xlsx")
-        Using zip As New Ionic.Zip.ZipFile
-            For i As Integer = 0 To parts.Length - 1 Step 2
-                zip.AddEntry(parts(i), parts(i + 1), System.Text.Encoding.UTF8)
-            Next
-            zip.Save(file)
-        End Using
-        Return file
-    End Function
-
     <Fact>
     Public Sub TableNameIsMarked()
         Dim stage = Function(name As String) CType(Sub(wb As Workbook)

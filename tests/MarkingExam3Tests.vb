@@ -7,25 +7,6 @@ Imports Microsoft.Office.Interop.Excel
 Public Class MarkingExam3Tests
     Private Const _Main As String = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
 
-    Private Shared Function AddSheet(ByVal wb As Workbook, ByVal name As String) As Worksheet
-        Dim ws As Worksheet = If(wb.Sheets.Count = 0, wb.Sheets.Add(), wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count)))
-        ws.Name = name
-        Return ws
-    End Function
-
-    ''' <summary>A workbook file holding the given parts (name, xml, name, xml...).</summary>
-    Private Shared Function Xlsx(ByVal ParamArray parts As String()) As String
-        Directory.CreateDirectory(Home)
-        Dim file As String = Path.Combine(Home, Guid.NewGuid().ToString("N") & ".xlsx")
-        Using zip As New Ionic.Zip.ZipFile
-            For i As Integer = 0 To parts.Length - 1 Step 2
-                zip.AddEntry(parts(i), parts(i + 1), Text.Encoding.UTF8)
-            Next
-            zip.Save(file)
-        End Using
-        Return file
-    End Function
-
     <Fact>
     Public Sub MergedAndCentredTitleIsMarkedRight()
         Dim stage = Function(merged As String) _

@@ -7,28 +7,10 @@ Imports Microsoft.Office.Interop.Excel
 Public Class MarkingExam4Tests
     Private Const Main As String = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
 
-    Private Shared Function Sheet(wb As Workbook, name As String) As Worksheet
-        Dim ws As Worksheet = If(wb.Sheets.Count = 0, wb.Sheets.Add(), wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count)))
-        ws.Name = name
-        Return ws
-    End Function
-
-    ''' <summary>A saved workbook of the given parts (name, XML, name, XML...), to be opened from the study folder.</summary>
-    Private Shared Function Xlsx(ParamArray parts As String()) As String
-        Dim path As String = IO.Path.Combine(StudyPath(), "saved.zip")
-        Using zip As New Ionic.Zip.ZipFile
-            For i = 0 To parts.Length - 1 Step 2
-                zip.AddEntry(parts(i), Text.Encoding.UTF8.GetBytes(parts(i + 1)))
-            Next
-            zip.Save(path)
-        End Using
-        Return path
-    End Function
-
     <Fact>
     Public Sub TaskIsMarkedFromTheLearnersWorkbook()
-        Assert.True(MarkTask(4, 15, Sub(wb) Sheet(wb, "表彰者").PageSetup.PrintArea = "$B$1:$E$7"))
-        Assert.False(MarkTask(4, 15, Sub(wb) Sheet(wb, "表彰者").PageSetup.PrintArea = "$B$1:$E$8"))
+        Assert.True(MarkTask(4, 15, Sub(wb) AddSheet(wb, "表彰者").PageSetup.PrintArea = "$B$1:$E$7"))
+        Assert.False(MarkTask(4, 15, Sub(wb) AddSheet(wb, "表彰者").PageSetup.PrintArea = "$B$1:$E$8"))
     End Sub
 
     ' Q4_08 reads Sheets(-1) inside its Try, Q4_09 adds no result at all, Q4_32 has two checks.
@@ -37,7 +19,7 @@ Public Class MarkingExam4Tests
     <InlineData(CShort(9))>
     <InlineData(CShort(32))>
     Public Sub MissingSheetIsWrong(questNo As Short)
-        Assert.False(MarkTask(4, questNo, Sub(wb) Sheet(wb, "Sheet1")))
+        Assert.False(MarkTask(4, questNo, Sub(wb) AddSheet(wb, "Sheet1")))
     End Sub
 
     ' The form found in the first row decides; every row must follow its own row, so a row left
@@ -48,7 +30,7 @@ Public Class MarkingExam4Tests
     <InlineData(CShort(31), "寄贈先", "D", 4, 8, "=IF(C{0}=""知育"",""ﾓｸﾓｸｼﾞｸﾞｿｰﾊﾟｽﾞﾙ"",""コロリンブースター"")")>
     Public Sub FormulaFollowsEachRow(questNo As Short, sheetName As String, column As String, first As Integer, last As Integer, form As String)
         Dim fill = Sub(wb As Workbook, slip As Boolean)
-                       Dim ws = Sheet(wb, sheetName)
+                       Dim ws = AddSheet(wb, sheetName)
                        For r = first To last
                            ws.Range(column & r).Formula = String.Format(form, If(slip AndAlso r = last, first, r))
                        Next
@@ -59,7 +41,7 @@ Public Class MarkingExam4Tests
 
     <Fact>
     Public Sub SortFormulaTakesAtMostThreeMoreArguments()
-        Dim e4 = Function(formula As String) New Action(Of Workbook)(Sub(wb) Sheet(wb, "表彰者").Range("E4").Formula = formula)
+        Dim e4 = Function(formula As String) New Action(Of Workbook)(Sub(wb) AddSheet(wb, "表彰者").Range("E4").Formula = formula)
         Assert.True(MarkTask(4, 14, e4("=SORT(H4:H7,1,1,FALSE)")))
         Assert.False(MarkTask(4, 14, e4("=SORTBY(H4:H7,I4:I7,1,J4:J7,1)")))
     End Sub
@@ -68,7 +50,7 @@ Public Class MarkingExam4Tests
     <Fact>
     Public Sub RangeFromTableKeepsBlackTextOnRowsWithoutALink()
         Dim stage = Sub(wb As Workbook, color As Integer)
-                        Dim ws = Sheet(wb, "団体総合")
+                        Dim ws = AddSheet(wb, "団体総合")
                         ws.Range("B3:H23").Borders.LineStyle = XlLineStyle.xlContinuous
                         ws.Range("B3:H23").Borders.Color = 13998939
                         With ws.Range("B3:H3")
@@ -86,7 +68,7 @@ Public Class MarkingExam4Tests
     <Fact>
     Public Sub PageSetupOfTheSheetIsRead()
         Dim stage = Sub(wb As Workbook, orientation As XlPageOrientation)
-                        With Sheet(wb, "改善ポイント").PageSetup
+                        With AddSheet(wb, "改善ポイント").PageSetup
                             .Orientation = orientation : .LeftMargin = 18 : .RightMargin = 18
                         End With
                     End Sub
@@ -103,8 +85,8 @@ Public Class MarkingExam4Tests
             "<x14:sparklineGroup displayEmptyCellsAs=""gap"" markers=""1""" & extra & " uid=""{1}""><x14:colorSeries theme=""5""/><x14:colorNegative theme=""6""/>" &
             "<x14:colorAxis rgb=""FF000000""/><x14:colorMarkers theme=""5""/></x14:sparklineGroup></x14:sparklineGroups></ext></extLst></worksheet>")
         Dim q2 As Action(Of Workbook) = Sub(wb)
-                                            Sheet(wb, "商品一覧")
-                                            Sheet(wb, "集計").Range("P4:P9").SparklineGroups.Add(XlSparkType.xlSparkLine, "C4:N9")
+                                            AddSheet(wb, "商品一覧")
+                                            AddSheet(wb, "集計").Range("P4:P9").SparklineGroups.Add(XlSparkType.xlSparkLine, "C4:N9")
                                         End Sub
         Assert.True(MarkTask(4, 2, q2, sourceFile:=sparklines("")))
         Assert.False(MarkTask(4, 2, q2, sourceFile:=sparklines(" high=""1""")))
@@ -119,8 +101,8 @@ Public Class MarkingExam4Tests
             "<filterColumn colId=""2""><filters><filter val=""炊飯器""/></filters></filterColumn><filterColumn colId=""3""><customFilters>" &
             "<customFilter operator=""greaterThan"" val=""" & price & """/></customFilters></filterColumn></autoFilter></worksheet>")
         Dim q34 As Action(Of Workbook) = Sub(wb)
-                                             Sheet(wb, "集計")
-                                             Sheet(wb, "商品一覧")
+                                             AddSheet(wb, "集計")
+                                             AddSheet(wb, "商品一覧")
                                          End Sub
         Assert.True(MarkTask(4, 34, q34, sourceFile:=filter("95000")))
         Assert.False(MarkTask(4, 34, q34, sourceFile:=filter("90000")))

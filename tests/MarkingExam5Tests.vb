@@ -6,12 +6,6 @@ Imports Microsoft.Office.Interop.Excel
 ''' </summary>
 Public Class MarkingExam5Tests
 
-    Private Shared Function AddSheet(ByVal wb As Workbook, ByVal name As String) As Worksheet
-        Dim ws As Worksheet = If(wb.Sheets.Count = 0, wb.Sheets.Add(), wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count)))
-        ws.Name = name
-        Return ws
-    End Function
-
     ' TestHelpers first, so that the history folder is in the tests' own application data folder.
     Private Shared ReadOnly _Home As String = Home
     Private Shared ReadOnly WidthFile As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup", "mogi5-project4.txt")

@@ -24,6 +24,31 @@ Friend Module TestHelpers
     End Function
 
     ''' <summary>
+    ''' A worksheet named name, added after the workbook's last sheet.
+    ''' </summary>
+    Function AddSheet(ByVal wb As Excel.Workbook, ByVal name As String) As Excel.Worksheet
+        Dim ws As Excel.Worksheet = If(wb.Sheets.Count = 0, wb.Sheets.Add(), wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count)))
+        ws.Name = name
+        Return ws
+    End Function
+
+    ''' <summary>
+    ''' A small workbook file of the given parts (name, text, name, text ...), for the tasks that read
+    ''' the saved workbook's XML.
+    ''' </summary>
+    Function Xlsx(ByVal ParamArray parts As String()) As String
+        Directory.CreateDirectory(Home)
+        Dim file As String = Path.Combine(Home, Guid.NewGuid().ToString("N") & ".xlsx")
+        Using zip As New Ionic.Zip.ZipFile
+            For i As Integer = 0 To parts.Length - 1 Step 2
+                zip.AddEntry(parts(i), parts(i + 1), Text.Encoding.UTF8)
+            Next
+            zip.Save(file)
+        End Using
+        Return file
+    End Function
+
+    ''' <summary>
     ''' Answers the program's message dialogs as they open, and returns their texts.
     ''' </summary>
     Function AnswerMessages(ByVal action As Action, Optional ByVal answer As DialogResult = DialogResult.OK) As List(Of String)
