@@ -76,7 +76,7 @@ Public Class fomStartMenu
     ''' </summary>
     Public Function StartExam(ByVal examNo As Short) As Boolean
         Dim newExam As New clsExam
-        If Not newExam.Load(examNo) OrElse Not StudyFolder.Open() Then Return False
+        If Not newExam.Load(examNo) OrElse Not _OpenEmptyStudyFolder() Then Return False
         Exam = newExam
         _ShowExam(Sub(frm) frm.StartExam(Exam, Exam.GetContainerList(), 0, StudyFolder.Path, False))
         Return True
@@ -87,7 +87,7 @@ Public Class fomStartMenu
     ''' </summary>
     Public Function StartTask(ByVal examNo As Short, ByVal questNo As Short) As Boolean
         Dim newExam As New clsExam
-        If Not newExam.Load(examNo) OrElse Not StudyFolder.Open() Then Return False
+        If Not newExam.Load(examNo) OrElse Not _OpenEmptyStudyFolder() Then Return False
         Dim quest As clsExamQuest = newExam.Quests.Find(Function(q) q.QuestNo = questNo)
         If quest Is Nothing Then Return False
         Exam = newExam
@@ -117,6 +117,13 @@ Public Class fomStartMenu
         Exam = backupExam
         _ShowExam(Sub(frm) frm.StartExam(Exam, containerList, index, StudyFolder.Path, True))
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Opens the study folder for a new exam or task, emptied of an earlier one's files.
+    ''' </summary>
+    Private Function _OpenEmptyStudyFolder() As Boolean
+        Return StudyFolder.Open() AndAlso StudyFolder.Clear()
     End Function
 
     Private Sub _ShowExam(ByVal start As Action(Of fomExam))

@@ -54,6 +54,12 @@ Public Class ProgramTests
         Assert.Equal("×", result.lvwResult.Items(0).SubItems(2).Text)
         Assert.Matches("^時間: \d\d:\d\d:\d\d$", result.lblTime.Text)
         result.Close()
+
+        ' The next exam starts in an emptied study folder.
+        File.WriteAllText(Path.Combine(_Study, "mogi1-project2.xlsx"), "learner's answer")
+        Assert.True(_Menu.StartExam(1))
+        Assert.False(File.Exists(Path.Combine(_Study, "mogi1-project2.xlsx")))
+        _ExamForm().EndExam(False)
     End Sub
 
     <Fact>
