@@ -93,6 +93,7 @@ Public Class Q1_06
         ' Office is closed before the four PDFs are deleted from both the study and backup
         ' folders. Each delete runs only if that file exists.
         _App.CloseOffice(False)
+        MyBase.AfterClose()
 
         Dim strPath1 As String = System.IO.Path.Combine(strDotxFile, "イギリス語学留学.pdf")
         Dim strPath2 As String = System.IO.Path.Combine(strDotxFile, "ｲｷﾞﾘｽ語学留学.pdf")

@@ -89,6 +89,7 @@ Public Class Q1_09
         Dim dir_path As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim backupPath As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Call _App.CloseOffice(False)
+        MyBase.AfterClose()
         Dim pdfPath As String = System.IO.Path.Combine(dir_path, "イギリス語学留学.pdf")
         Dim pdfPath2 As String = System.IO.Path.Combine(dir_path, "ｲｷﾞﾘｽ語学留学.pdf")
         Dim backupPdfPath As String = System.IO.Path.Combine(backupPath, "イギリス語学留学.pdf")

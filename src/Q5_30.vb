@@ -85,6 +85,7 @@ Public Class Q5_30
 
         ' Excel を閉じる
         _App.CloseOffice(False)
+        MyBase.AfterClose()
 
         ' 前回のファイルを削除
         Dim filePath1 As String = IO.Path.Combine(studyDocumentPath, "請求書.pdf")

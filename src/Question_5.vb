@@ -237,6 +237,7 @@ Public Class Q5_35
 
         ' Office is closed before the files are deleted.
         _App.CloseOffice(False)
+        MyBase.AfterClose()
 
         Dim targetPath As String = IO.Path.Combine(StudyCurrentFolderPath, "請求書.pdf")
         Dim backupPath As String = IO.Path.Combine(backupFolder, "請求書.pdf")

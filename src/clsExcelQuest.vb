@@ -933,6 +933,12 @@ Public MustInherit Class clsExcelQuest
     Private _EscapeErrorCheck As New clsCommon.EscapeRegValue
     Private _EscapeMacroSecurity As New clsCommon.EscapeRegValue
     Private _EscapeVbaAcess As New clsCommon.EscapeRegValue
+    Private _CustomMargin As New CustomMargin
+
+    ' The ribbon's visibility before the session. Each look starts an Excel of its own, so only
+    ' the session's first task sets it aside (Nothing until then), and only that task puts it back.
+    Private Shared _EscRibbonVisible As Boolean?
+    Private _IsRibbonEscaped As Boolean
 
     Public Overrides Sub BeforeOpen(Optional isRestore As Boolean = False)
 
@@ -949,6 +955,40 @@ Public MustInherit Class clsExcelQuest
         clsCommon.SetRegValue(clsMos.OfficeErrorCheckingKey, "NumberAsText", True, RegistryValueKind.DWord)
         clsCommon.SetRegValue("Software\Microsoft\Office\16.0\Excel\Security", "AccessVBOM", True, RegistryValueKind.DWord)
 
+        _CustomMargin.Escape(True)
+
+        ' The user's chart and theme templates are moved aside, so the exam's galleries show none.
+        _EscapeFolder(_EscapeCharts, clsMos.GetTemplatesChartsFolderPath())
+        _EscapeFolder(_EscapeThemeTemplate, clsMos.GetTemplatesDocumentThemesFolderPath())
+        _EscapeFolder(_EscapeThemeColors, clsMos.GetDocumentThemesThemeColorsPath())
+        _EscapeFolder(_EscapeThemeFonts, clsMos.GetDocumentThemesThemeFontsPath())
+
+        ' The ribbon is shown for the exam.
+        If Not _EscRibbonVisible.HasValue Then
+            _EscRibbonVisible = clsMos.getCmdbarDispStatus("Ribbon")
+            _IsRibbonEscaped = True
+            If Not _EscRibbonVisible.Value Then clsMos.setCmdbarDispStatus("Ribbon", True)
+        End If
+
+        SetOfficeQuickAccessToolbarStyle()
+
+    End Sub
+
+    Private Shared Sub _EscapeFolder(ByVal escapes As Dictionary(Of String, clsOfficeQuest.EscapeFile), ByVal folder As String)
+        If Not IO.Directory.Exists(folder) Then Exit Sub
+        For Each path As String In IO.Directory.GetFiles(folder)
+            If path.EndsWith(clsOfficeQuest.EscapeFile.AsideExtension) Then Continue For
+            Dim escape As New clsOfficeQuest.EscapeFile
+            escape.Escape(path)
+            escapes(path) = escape
+        Next
+    End Sub
+
+    Private Shared Sub _RestoreFolder(ByVal escapes As Dictionary(Of String, clsOfficeQuest.EscapeFile))
+        For Each escape As clsOfficeQuest.EscapeFile In escapes.Values
+            escape.Restore()
+        Next
+        escapes.Clear()
     End Sub
 
     Public Overrides Sub AfterLoad(Optional isRestore As Boolean = False)
@@ -991,22 +1031,48 @@ Public MustInherit Class clsExcelQuest
         End If
 
         If Not IsNothing(_EscapeMacroSecurity) Then
-            clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "VBAWarnings", _EscapeMacroSecurity, RegistryValueKind.DWord)
+            clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "VBAWarnings", _EscapeMacroSecurity, RegistryValueKind.DWord)
         Else
-            clsCommon.DeleteRegValue(clsMos.OfficeOptionsKey, "VBAWarnings")
+            clsCommon.DeleteRegValue(clsMos.OfficeSecurityKey, "VBAWarnings")
         End If
 
 
         If Not IsNothing(_EscapeVbaAcess) Then
-            clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "AccessVBOM", _EscapeVbaAcess, RegistryValueKind.DWord)
+            clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "AccessVBOM", _EscapeVbaAcess, RegistryValueKind.DWord)
         Else
-            clsCommon.DeleteRegValue(clsMos.OfficeOptionsKey, "AccessVBOM")
+            clsCommon.DeleteRegValue(clsMos.OfficeSecurityKey, "AccessVBOM")
         End If
 
         If Not IsNothing(_EscDeveloperTools) Then
             clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "DeveloperTools", _EscDeveloperTools, RegistryValueKind.DWord)
         Else
             clsCommon.DeleteRegValue(clsMos.OfficeOptionsKey, "DeveloperTools")
+        End If
+
+        _CustomMargin.Restore()
+
+        _RestoreFolder(_EscapeCharts)
+        _RestoreFolder(_EscapeThemeTemplate)
+        _RestoreFolder(_EscapeThemeColors)
+        _RestoreFolder(_EscapeThemeFonts)
+
+        ' The first task to close finds the user's toolbar style still saved: it keeps the exam's
+        ' style in the study folder, puts the user's back and deletes the user's files.
+        Dim studyFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
+                                                    clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
+        Dim historyFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim userFile As String = IO.Path.Combine(historyFolder, "user_regiq3.txt")
+        Dim userFile2 As String = IO.Path.Combine(historyFolder, "user_regiq3-2.txt")
+        If IO.File.Exists(userFile) Then
+            EvacuateTempQuickAccessToolbarStyle(IO.Path.Combine(studyFolder, "regiq3.txt"), IO.Path.Combine(studyFolder, "regiq3-2.txt"))
+            ReadUserQuickAccessToolbarStyle(userFile, userFile2)
+            DeleteUserQuickAccessToolbarStyle(userFile, userFile2)
+        End If
+
+        If _IsRibbonEscaped Then
+            clsMos.setCmdbarDispStatus("Ribbon", _EscRibbonVisible.Value)
+            _EscRibbonVisible = Nothing
+            _IsRibbonEscaped = False
         End If
 
         MyBase.AfterClose()
@@ -1034,14 +1100,14 @@ Public MustInherit Class clsExcelQuest
 
         Public Sub Escape(Optional isClear As Boolean = True)
 
-            ' The options key must already exist. OpenSubKey returns Nothing otherwise, and the
-            ' GetValue call fails.
+            ' A missing options key (Excel never started) holds no margins: the snapshot stays empty.
             Dim regKey As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(clsMos.OfficeOptionsKey, True)
 
             ' The earlier snapshot is dropped first. Calling Escape twice with isClear leaves an
             ' empty snapshot, because the first call already deleted the values, and Restore then
             ' deletes every margin key.
             _TmpRegValueList.Clear()
+            If IsNothing(regKey) Then Exit Sub
 
             For Each key As String In _TmpRegKeyList
 
@@ -1065,6 +1131,7 @@ Public MustInherit Class clsExcelQuest
         Public Sub Restore()
 
             Dim regKey As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(clsMos.OfficeOptionsKey, True)
+            If IsNothing(regKey) Then Exit Sub
 
             For Each key As String In _TmpRegKeyList
 
@@ -1146,6 +1213,7 @@ Public MustInherit Class clsExcelQuest
         'ユーザー設定の一時退避ファイルの存在確認
         If Not System.IO.File.Exists(userFileFullName) Then
             '無ければ作成する
+            System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(userFileFullName))
             EvacuateUserQuickAccessToolbarStyle(userFileFullName, userFileFullName2)
         Else
             '既にユーザー設定の一時退避ファイルが作成済みの場合はレジストリ読込時に表示・非表示をしているためまずい
@@ -1166,14 +1234,12 @@ Public MustInherit Class clsExcelQuest
             '既にユーザー設定の一時退避ファイルが作成済みの場合修正せずに読込処理をif節で行っているため問題なし
             If Not existUserSettingsTemp Then
                 '01 ⇒ 5（Excel2013はこれでなければ出力されない）
-                Dim regValue1Length As Integer = CStr(regValue).Length
-                ' The value passed on is the length of the current value's decimal text, reread as
-                ' hex. A current value of 16 has text "16" of length 2, giving 2. A missing value
-                ' gives CStr(Nothing) = "", so length 0. A length of 10 or more would format as
-                ' "a" and fail the CInt.
-                Dim regValue1LengthHex As Integer = CInt(regValue1Length.ToString("x"))
+                ' The current value's hex digits are passed on as a decimal-looking number: 16 (0x10)
+                ' gives 10, so 0x510 is written. A missing value gives 0. A hex digit a-f fails the
+                ' CInt.
+                Dim regValue1Hex As Integer = CInt(CLng(regValue).ToString("x"))
                 EnableComingSoonActive()
-                SetOfficeQuickAccessToolbarHidden(regValue1LengthHex)     'レジストリを登録..通常ユーザーなので無理。予め設定しておいてもらう情報科作業
+                SetOfficeQuickAccessToolbarHidden(regValue1Hex)     'レジストリを登録..通常ユーザーなので無理。予め設定しておいてもらう情報科作業
             End If
         End If
 
@@ -1241,19 +1307,15 @@ Public MustInherit Class clsExcelQuest
         Dim regValue As Object = clsCommon.GetRegValue(quickAccessToolbarStyleKey, "QuickAccessToolbarStyle")
         Dim regValue2 As Object = clsCommon.GetRegValue(quickAccessToolbarStyleKey2, "EnableComingSoon")
 
-        If Not IsNothing(regValue) Then
-            ' The writer appends. If the file already has text, the new digits are joined onto it.
-            ' A missing registry value creates no file at all.
-            Dim tmpUser As New System.IO.StreamWriter(userFileFullNameReg, True, System.Text.Encoding.GetEncoding("shift_jis"))
-            tmpUser.Write(CType(regValue, Long))
-            tmpUser.Close()
-        End If
+        ' Both files are written (overwritten), and a missing registry value leaves its file empty,
+        ' so the backup exists after the first call and is not taken again from the exam's values.
+        Dim tmpUser As New System.IO.StreamWriter(userFileFullNameReg, False, System.Text.Encoding.GetEncoding("shift_jis"))
+        If Not IsNothing(regValue) Then tmpUser.Write(CType(regValue, Long))
+        tmpUser.Close()
 
-        If Not IsNothing(regValue2) Then
-            Dim tmpUser As New System.IO.StreamWriter(userFileFullNameReg2, True, System.Text.Encoding.GetEncoding("shift_jis"))
-            tmpUser.Write(CType(regValue2, Long))
-            tmpUser.Close()
-        End If
+        Dim tmpUser2 As New System.IO.StreamWriter(userFileFullNameReg2, False, System.Text.Encoding.GetEncoding("shift_jis"))
+        If Not IsNothing(regValue2) Then tmpUser2.Write(CType(regValue2, Long))
+        tmpUser2.Close()
 
     End Sub
 
@@ -1282,12 +1344,19 @@ Public MustInherit Class clsExcelQuest
         Dim regValue As String = tmp.ReadToEnd()
         tmp.Close()
         ' Same ordering as the exam files. Both user files must exist, or the call throws after
-        ' the first value is set.
-        clsCommon.SetRegValue(quickAccessToolbarStyleKey, "QuickAccessToolbarStyle", regValue, RegistryValueKind.DWord)
+        ' the first value is set. An empty file stands for a value that was absent: it is deleted.
+        _SetOrDeleteRegValue(quickAccessToolbarStyleKey, "QuickAccessToolbarStyle", regValue)
         Dim tmp2 As New System.IO.StreamReader(userFileFullNameReg2, System.Text.Encoding.GetEncoding("shift_jis"))
         Dim regValue2 As String = tmp2.ReadToEnd()
         tmp2.Close()
-        clsCommon.SetRegValue(quickAccessToolbarStyleKey2, "EnableComingSoon", regValue2, RegistryValueKind.DWord)
+        _SetOrDeleteRegValue(quickAccessToolbarStyleKey2, "EnableComingSoon", regValue2)
+    End Sub
+    Private Shared Sub _SetOrDeleteRegValue(ByVal key As String, ByVal name As String, ByVal value As String)
+        If value = "" Then
+            clsCommon.DeleteRegValue(key, name)
+        Else
+            clsCommon.SetRegValue(key, name, value, RegistryValueKind.DWord)
+        End If
     End Sub
     Public Sub DeleteTempQuickAccessToolbarStyle(ByVal tmpExamFileFullNameReg As String, ByVal tmpExamFileFullNameReg2 As String)
         '一時処理ファイル削除

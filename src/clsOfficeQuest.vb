@@ -146,12 +146,13 @@ Public MustInherit Class clsOfficeQuest
     ''' it back. Restore also removes a file made at that path in between.
     ''' </summary>
     Public Class EscapeFile
+        Public Const AsideExtension As String = ".mos365escape"
         Private _Path As String
         Private _Existed As Boolean
 
         Private ReadOnly Property _AsidePath As String
             Get
-                Return _Path & ".mos365escape"
+                Return _Path & AsideExtension
             End Get
         End Property
 
