@@ -935,11 +935,6 @@ Public MustInherit Class clsExcelQuest
     Private _EscapeVbaAcess As New clsCommon.EscapeRegValue
     Private _CustomMargin As New CustomMargin
 
-    ' The ribbon's visibility before the session. Each look starts an Excel of its own, so only
-    ' the session's first task sets it aside (Nothing until then), and only that task puts it back.
-    Private Shared _EscRibbonVisible As Boolean?
-    Private _IsRibbonEscaped As Boolean
-
     Public Overrides Sub BeforeOpen(Optional isRestore As Boolean = False)
 
         MyBase.BeforeOpen(isRestore)
@@ -962,13 +957,6 @@ Public MustInherit Class clsExcelQuest
         _EscapeFolder(_EscapeThemeTemplate, clsMos.GetTemplatesDocumentThemesFolderPath())
         _EscapeFolder(_EscapeThemeColors, clsMos.GetDocumentThemesThemeColorsPath())
         _EscapeFolder(_EscapeThemeFonts, clsMos.GetDocumentThemesThemeFontsPath())
-
-        ' The ribbon is shown for the exam.
-        If Not _EscRibbonVisible.HasValue Then
-            _EscRibbonVisible = clsMos.getCmdbarDispStatus("Ribbon")
-            _IsRibbonEscaped = True
-            If Not _EscRibbonVisible.Value Then clsMos.setCmdbarDispStatus("Ribbon", True)
-        End If
 
         SetOfficeQuickAccessToolbarStyle()
 
@@ -1067,12 +1055,6 @@ Public MustInherit Class clsExcelQuest
             EvacuateTempQuickAccessToolbarStyle(IO.Path.Combine(studyFolder, "regiq3.txt"), IO.Path.Combine(studyFolder, "regiq3-2.txt"))
             ReadUserQuickAccessToolbarStyle(userFile, userFile2)
             DeleteUserQuickAccessToolbarStyle(userFile, userFile2)
-        End If
-
-        If _IsRibbonEscaped Then
-            clsMos.setCmdbarDispStatus("Ribbon", _EscRibbonVisible.Value)
-            _EscRibbonVisible = Nothing
-            _IsRibbonEscaped = False
         End If
 
         MyBase.AfterClose()

@@ -27,6 +27,8 @@ Public Class fomExam
     Private _Quests As New List(Of clsOfficeQuest)
     Private _QuestObjects As New Dictionary(Of clsExamQuest, clsOfficeQuest)
     Private _TickCount As Integer
+    ' The ribbon's visibility before the session (each look starts an Excel of its own).
+    Private _RibbonVisible As Boolean = True
 
     Friend lblProject As New Label With {.Dock = DockStyle.Top, .Height = 24}
     Friend lblTime As New Label With {.Dock = DockStyle.Top, .Height = 24}
@@ -92,6 +94,8 @@ Public Class fomExam
                 _QuestObjects(quest) = obj
             Next
         Next
+        _RibbonVisible = clsMos.getCmdbarDispStatus("Ribbon")
+        If Not _RibbonVisible Then clsMos.setCmdbarDispStatus("Ribbon", True)
         For Each obj As clsOfficeQuest In _Quests
             obj.BeforeOpen(isRestore)
         Next
@@ -185,6 +189,7 @@ Public Class fomExam
         For i As Integer = _Quests.Count - 1 To 0 Step -1
             _Quests(i).AfterClose()
         Next
+        If Not _RibbonVisible Then clsMos.setCmdbarDispStatus("Ribbon", False)
         If Not IsTask Then clsBackup.DeleteBackupXml()
         ResultForm = New fomResult
         ResultForm.ShowResult(Exam, ContainerList, ExamTimer)

@@ -35,8 +35,10 @@ Public Class ProgramTests
 
     <Fact>
     Sub AnExamIsTakenToItsResults()
+        clsMos.setCmdbarDispStatus("Ribbon", False)
         Assert.True(_Menu.StartExam(1))
         Dim frm As fomExam = _ExamForm()
+        Assert.True(clsMos.getCmdbarDispStatus("Ribbon"))
         Assert.True(File.Exists(Path.Combine(_Study, "mogi1-project1.xlsx")))
         Assert.Contains("タスク4:", frm.txtTask.Text)
         Assert.True(clsBackup.IsExist)
@@ -48,6 +50,8 @@ Public Class ProgramTests
         frm.EndExam(False)
         Assert.True(frm.ExamEnd)
         Assert.False(clsBackup.IsExist)
+        Assert.False(clsMos.getCmdbarDispStatus("Ribbon"))
+        clsMos.setCmdbarDispStatus("Ribbon", True)
         Dim result As fomResult = frm.ResultForm
         Assert.Equal("得点: 1 / 35", result.lblScore.Text)
         Assert.Equal("○", result.lvwResult.Items(3).SubItems(2).Text)

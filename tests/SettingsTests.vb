@@ -17,7 +17,6 @@ Public Class SettingsTests
         For Each folder As String In {_TemplatesFolder, Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")}
             If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Next
-        _Ribbon.Visible = True
         _ClearRegistry()
         For Each v In _Saved
             Dim parts As String() = v.Key.Split("|"c)
@@ -26,12 +25,6 @@ Public Class SettingsTests
             End Using
         Next
     End Sub
-
-    Private Shared ReadOnly Property _Ribbon As Microsoft.Office.Core.CommandBar
-        Get
-            Return New Microsoft.Office.Interop.Excel.Application().CommandBars("Ribbon")
-        End Get
-    End Property
 
     Private Shared Sub _ClearRegistry()
         For Each root As String In _Roots
@@ -101,7 +94,6 @@ Public Class SettingsTests
                 File.WriteAllText(Path.Combine(folder, "own.xml"), folder)
             Next
             File.WriteAllText(chart, "own")
-            _Ribbon.Visible = False
         End If
         Dim values As List(Of String) = _Values()
         Dim files As List(Of String) = _Files()
@@ -132,7 +124,6 @@ Public Class SettingsTests
             Assert.Equal(If(isSet, &H510, &H500), clsCommon.GetRegValue("SOFTWARE\Microsoft\Office\16.0\Common\Toolbars\Excel", "QuickAccessToolbarStyle"))
             Assert.Equal(If(isSet, CObj(2), Nothing), clsCommon.GetRegValue(clsMos.OfficeOptionsKey, "Maximized"))
             Assert.All(_Files(), Sub(f) Assert.Contains(clsOfficeQuest.EscapeFile.AsideExtension & "=", f))
-            Assert.True(_Ribbon.Visible)
             ' What the learner and Excel change during the exam.
             clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "CustomTopMargin", 720, RegistryValueKind.DWord)
             clsCommon.SetRegValue(clsMosBase.InternetExplorerKey & "\TypedURLs", "url1", "http://exam.example/", RegistryValueKind.String)
@@ -148,7 +139,6 @@ Public Class SettingsTests
 
         Assert.Equal(values, _Values())
         Assert.Equal(files, _Files())
-        Assert.Equal(Not isSet, _Ribbon.Visible)
     End Sub
 
 End Class
