@@ -40,30 +40,17 @@ Public Class clsExam
                 _Containers = _LoadContainers(examNo)
             End If
             Quests = _Containers.SelectMany(Function(c) c.Quests).ToList()
-            If IsRandom Then Return SetQuestXml(roots, Nothing)
-            Return SetExamXml(roots(examNo - 1))
+            Return SetQuestXml(roots, Nothing)
         Catch ex As Exception
             Return False
         End Try
     End Function
 
     ''' <summary>
-    ''' 出題順のプロジェクト。問題は Quests と同じオブジェクト。
-    ''' バックアップから復元した試験では Quests の並びから組み立てる。
+    ''' 読み込んだ試験の出題順のプロジェクト。問題は Quests と同じオブジェクト。
+    ''' （バックアップからの再開では clsBackup.ReadBackupContainerListXml が同じものを返す）
     ''' </summary>
     Public Function GetContainerList() As List(Of clsExamQuestContainer)
-        If IsNothing(_Containers) Then
-            _Containers = New List(Of clsExamQuestContainer)
-            For Each quest As clsExamQuest In Quests
-                Dim container As clsExamQuestContainer = _Containers.LastOrDefault()
-                If IsNothing(container) OrElse container.ExamNo <> quest.ExamNo OrElse container.CategoryNo <> quest.CategoryNo Then
-                    container = New clsExamQuestContainer With {.ExamNo = quest.ExamNo, .CategoryNo = quest.CategoryNo,
-                        .SourceFileName = _LoadContainers(quest.ExamNo).First(Function(c) c.CategoryNo = quest.CategoryNo).SourceFileName}
-                    _Containers.Add(container)
-                End If
-                container.Quests.Add(quest)
-            Next
-        End If
         Return _Containers
     End Function
 
@@ -73,7 +60,7 @@ Public Class clsExam
     Public Function SetResultQuestList(ByVal examNode As XmlNode) As Boolean
         Try
             ExamNo = CShort(examNode.Attributes("no").Value)
-            IsRandom = CBool(examNode.Attributes("random").Value)
+            IsRandom = (ExamNo = clsMosBase.ExamRandomNo)
             timeStr = examNode.Attributes("timeStr")?.Value
             UseTime = New DateTime(CLng(If(examNode.Attributes("useTime")?.Value, "0")))
             Quests = New List(Of clsExamQuest)
@@ -88,7 +75,6 @@ Public Class clsExam
         Catch ex As Exception
             Return False
         End Try
-        _Containers = Nothing
         Return Quests.Count > 0
     End Function
 
@@ -118,7 +104,6 @@ Public Class clsExam
     Public Function GetResultXml(ByVal doc As XmlDocument, ByVal isBackup As Boolean) As XmlElement
         Dim examNode As XmlElement = doc.CreateElement("exam")
         examNode.SetAttribute("no", CStr(ExamNo))
-        examNode.SetAttribute("random", CStr(IsRandom))
         If isBackup Then
             If Not IsNothing(timeStr) Then examNode.SetAttribute("timeStr", timeStr)
             examNode.SetAttribute("useTime", CStr(UseTime.Ticks))

@@ -99,7 +99,6 @@ Public Class fomExam
         For Each obj As clsOfficeQuest In _Quests
             obj.BeforeOpen(isRestore)
         Next
-        _App.OpenOffice(isRestore)
         ExamTimer = timer
         ExamTimer.Start()
         If isRestore Then ExamTimer.UseTime = Exam.UseTime
@@ -127,7 +126,7 @@ Public Class fomExam
         End If
         Dim path As String = IO.Path.Combine(_StudyPath, fileName)
         If Not IO.File.Exists(path) Then IO.File.Copy(clsMosBase.GetExamFilePath(container.ExamNo, container.SourceFileName), path)
-        If _App.Hwnd = IntPtr.Zero Then _App.OpenOffice(isRestore)
+        _App.OpenOffice(isRestore)
         _App.OpenFile(path)
         For Each obj As clsOfficeQuest In _ProjectQuests()
             obj.AfterOpen(isRestore)

@@ -111,7 +111,6 @@ Public Class fomStartMenu
             clsBackup.DeleteBackupXml()
             Return False
         End If
-        backupExam.IsRandom = backup.ReadBackupRandomModeXml()
         Dim index As Integer = backup.ReadBackupQuestContainerIndexXml()
         If Not StudyFolder.Open() Then Return False
         Exam = backupExam
