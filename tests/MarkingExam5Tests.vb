@@ -131,9 +131,7 @@ Public Class MarkingExam5Tests
         ws.Range("B:B").ColumnWidth = 10.5
         ws.Range("C:C").ColumnWidth = 6.5
         Dim hook As New clsExamQuest With {.ExamNo = 5, .QuestNo = hookQuestNo}
-        Dim hookTask As clsOfficeQuest = CType(Activator.CreateInstance(GetType(clsMos).Assembly.GetType(hook.ClassName, True)), clsOfficeQuest)
-        hookTask.Init(app, MOS365.My.MyProject.Forms.fomExam, hook, StudyPath())
-        hookTask.BeforeProject(isTask)
+        NewTask(app, hook).BeforeProject(isTask)
 
         Dim labels = {"午前", "午後", "夜間"}
         ws.Range("C:K").ColumnWidth = width
@@ -146,9 +144,7 @@ Public Class MarkingExam5Tests
         Next
         ws.Range("K5").Borders(XlBordersIndex.xlEdgeRight).LineStyle = XlLineStyle.xlContinuous
         Dim quest As New clsExamQuest With {.ExamNo = 5, .QuestNo = 20}
-        Dim task As clsOfficeQuest = CType(Activator.CreateInstance(GetType(clsMos).Assembly.GetType(quest.ClassName, True)), clsOfficeQuest)
-        task.Init(app, MOS365.My.MyProject.Forms.fomExam, quest, StudyPath())
-        task.SetMark(False)
+        NewTask(app, quest).SetMark(False)
         app.CloseOffice()
         Return quest.IsMarked AndAlso quest.IsRight
     End Function

@@ -103,9 +103,7 @@ Public Class SettingsTests
         Dim app As New clsExcelWindow
         Dim tasks As New List(Of clsOfficeQuest)
         For Each questNo As Short In {6, 7}
-            Dim quest As New clsExamQuest With {.ExamNo = 1, .QuestNo = questNo}
-            Dim task As clsOfficeQuest = CType(Activator.CreateInstance(GetType(clsMos).Assembly.GetType(quest.ClassName, True)), clsOfficeQuest)
-            task.Init(app, exam, quest, _Study)
+            Dim task As clsOfficeQuest = NewTask(app, New clsExamQuest With {.ExamNo = 1, .QuestNo = questNo})
             task.BeforeOpen(False)
             tasks.Add(task)
         Next

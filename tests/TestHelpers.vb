@@ -89,10 +89,18 @@ Friend Module TestHelpers
         app.OpenOffice()
         app.OpenFile(path)
         stage(app.App.ActiveWorkbook)
-        Dim task As clsOfficeQuest = CType(Activator.CreateInstance(GetType(clsMos).Assembly.GetType(quest.ClassName, True)), clsOfficeQuest)
-        task.Init(app, MOS365.My.MyProject.Forms.fomExam, quest, StudyPath())
-        task.SetMark(False)
+        NewTask(app, quest).SetMark(False)
         app.CloseOffice()
         Return quest.IsMarked AndAlso quest.IsRight
+    End Function
+
+    ''' <summary>
+    ''' The task object of quest, made from its class name and joined to app, the exam form and the
+    ''' study folder, as the exam form makes it.
+    ''' </summary>
+    Function NewTask(ByVal app As clsOfficeWindow, ByVal quest As clsExamQuest) As clsOfficeQuest
+        Dim task As clsOfficeQuest = CType(Activator.CreateInstance(GetType(clsMos).Assembly.GetType(quest.ClassName, True)), clsOfficeQuest)
+        task.Init(app, MOS365.My.MyProject.Forms.fomExam, quest, StudyPath())
+        Return task
     End Function
 End Module
