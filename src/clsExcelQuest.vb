@@ -1046,13 +1046,11 @@ Public MustInherit Class clsExcelQuest
 
         ' The first task to close finds the user's toolbar style still saved: it keeps the exam's
         ' style in the study folder, puts the user's back and deletes the user's files.
-        Dim studyFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
-                                                    clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         Dim historyFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
         Dim userFile As String = IO.Path.Combine(historyFolder, "user_regiq3.txt")
         Dim userFile2 As String = IO.Path.Combine(historyFolder, "user_regiq3-2.txt")
         If IO.File.Exists(userFile) Then
-            EvacuateTempQuickAccessToolbarStyle(IO.Path.Combine(studyFolder, "regiq3.txt"), IO.Path.Combine(studyFolder, "regiq3-2.txt"))
+            EvacuateTempQuickAccessToolbarStyle(IO.Path.Combine(StudyCurrentFolderPath, "regiq3.txt"), IO.Path.Combine(StudyCurrentFolderPath, "regiq3-2.txt"))
             ReadUserQuickAccessToolbarStyle(userFile, userFile2)
             DeleteUserQuickAccessToolbarStyle(userFile, userFile2)
         End If
