@@ -56,8 +56,8 @@ Public Class Q1_18
                         objResult.AddResult(cht.HasLegend)
 
                         '5.データラベルが際の位置にパーセントで表示されている
-                        objResult.AddResult(Not IsNothing(cht.Axes(XlAxisType.xlCategory, XlAxisGroup.xlPrimary)))
-                        objResult.AddResult(Not IsNothing(cht.Axes(XlAxisType.xlValue, XlAxisGroup.xlPrimary)))
+                        ' A pie chart has no axes (asking for one throws).
+                        objResult.AddResult(cht.Axes.Count = 0)
 
                         ' A chart with no series adds no label results here. Each series with
                         ' labels adds three results, and each series without labels adds one

@@ -19,14 +19,12 @@ Public Class Q1_19
                     '1.印刷の向きが「縦」
                     objResult.AddResult(.Orientation = XlPageOrientation.xlPortrait)
                     '2.余白の設定が「広い」に設定されている
-                    objResult.AddResult(.LeftMargin = 50.4)
-                    objResult.AddResult(.RightMargin = 50.4)
-                    objResult.AddResult(.TopMargin = 54)
-                    objResult.AddResult(.BottomMargin = 54)
-                    ' The comparison is an exact Double equality, so this literal has to match the
-                    ' stored value to the last bit.
-                    objResult.AddResult(.HeaderMargin = 21.599999999999998)
-                    objResult.AddResult(.FooterMargin = 21.599999999999998)
+                    objResult.AddResult(.LeftMargin = 72)
+                    objResult.AddResult(.RightMargin = 72)
+                    objResult.AddResult(.TopMargin = 72)
+                    objResult.AddResult(.BottomMargin = 72)
+                    objResult.AddResult(.HeaderMargin = 36)
+                    objResult.AddResult(.FooterMargin = 36)
                 End With
             Else
                 objResult.AddResult(False)

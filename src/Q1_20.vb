@@ -204,17 +204,16 @@ Public Class Q1_20
                         If aE4Formula(1) = aEiFormula(1) Then
 
                             ' These patterns accept any digit string as ignore_empty, such as 1 or
-                            ' 0, which the literal branches above do not list. IsMatch is not
-                            ' anchored, so a formula that contains the pattern with other text
-                            ' around it still matches.
-                            Dim regParam_TEXT_COMB As String = "=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,\[\@販売単価]\)"                'E4テキスト式　JOIN式　標準
-                            Dim regParam_TEXT_RNG1 As String = "=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",B4,D4\)"                                        'E4テキスト式　JOIN式　セル番地
-                            Dim regParam_TEXT_QUOTE_COMB As String = "=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,\[\@販売単価]\)"    'E4テキスト式　JOIN式　標準
-                            Dim regParam_TEXT_QUOTE_RNG1 As String = "=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",B4,D4\)"                            'E4テキスト式　JOIN式　セル番地
-                            Dim regParam_TEXT_QUOTE_RNG2 As String = "=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,D4\)"
-                            Dim regParam_TEXT_QUOTE_RNG3 As String = "=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",B4,\[\@販売単価]\)"
-                            Dim regParam_TEXT_RNG2 As String = "=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,D4\)"
-                            Dim regParam_TEXT_RNG3 As String = "=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",B4,\[\@販売単価]\)"
+                            ' 0, which the literal branches above do not list. They are anchored,
+                            ' so a formula with other text around the pattern does not match.
+                            Dim regParam_TEXT_COMB As String = "^=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,\[\@販売単価]\)$"                'E4テキスト式　JOIN式　標準
+                            Dim regParam_TEXT_RNG1 As String = "^=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",B4,D4\)$"                                        'E4テキスト式　JOIN式　セル番地
+                            Dim regParam_TEXT_QUOTE_COMB As String = "^=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,\[\@販売単価]\)$"    'E4テキスト式　JOIN式　標準
+                            Dim regParam_TEXT_QUOTE_RNG1 As String = "^=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",B4,D4\)$"                            'E4テキスト式　JOIN式　セル番地
+                            Dim regParam_TEXT_QUOTE_RNG2 As String = "^=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,D4\)$"
+                            Dim regParam_TEXT_QUOTE_RNG3 As String = "^=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",B4,\[\@販売単価]\)$"
+                            Dim regParam_TEXT_RNG2 As String = "^=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,D4\)$"
+                            Dim regParam_TEXT_RNG3 As String = "^=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",B4,\[\@販売単価]\)$"
 
                             If Regex.IsMatch(E4target.Formula, regParam_TEXT_COMB) Then
                                 result.AddResult(Regex.IsMatch(Ei.Formula, regParam_TEXT_COMB))
@@ -229,7 +228,7 @@ Public Class Q1_20
                             ElseIf Regex.IsMatch(E4target.Formula, regParam_TEXT_RNG1) Then
                                 ' The pattern is rebuilt for the current row, so for row 7 it
                                 ' expects B7 and D7 where E4 has B4 and D4.
-                                Dim regParam_TEXT_RNG1_Ei As String = "=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",B" & i.ToString & ",D" & i.ToString & "\)"
+                                Dim regParam_TEXT_RNG1_Ei As String = "^=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",B" & i.ToString & ",D" & i.ToString & "\)$"
                                 result.AddResult(Regex.IsMatch(Ei.Formula, regParam_TEXT_RNG1_Ei))
                                 result.AddResult(Ei.Text <> "#VALUE!")
                                 result.AddResult(Ei.Text <> "#NAME?")
@@ -244,7 +243,7 @@ Public Class Q1_20
                                     Exit Do
                                 End If
                             ElseIf Regex.IsMatch(E4target.Formula, regParam_TEXT_QUOTE_RNG1) Then
-                                Dim regParam_TEXT_QUOTE_RNG1_Ei As String = "=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",B" & i.ToString & ",D" & i.ToString & "\)"
+                                Dim regParam_TEXT_QUOTE_RNG1_Ei As String = "^=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",B" & i.ToString & ",D" & i.ToString & "\)$"
                                 result.AddResult(Regex.IsMatch(Ei.Formula, regParam_TEXT_QUOTE_RNG1_Ei))
                                 result.AddResult(Ei.Text <> "#VALUE!")
                                 result.AddResult(Ei.Text <> "#NAME?")
@@ -252,7 +251,7 @@ Public Class Q1_20
                                     Exit Do
                                 End If
                             ElseIf Regex.IsMatch(E4target.Formula, regParam_TEXT_QUOTE_RNG2) Then
-                                Dim regParam_TEXT_QUOTE_RNG2_Ei As String = "=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,D" & i.ToString & "\)"
+                                Dim regParam_TEXT_QUOTE_RNG2_Ei As String = "^=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,D" & i.ToString & "\)$"
                                 result.AddResult(Regex.IsMatch(Ei.Formula, regParam_TEXT_QUOTE_RNG2_Ei))
                                 result.AddResult(Ei.Text <> "#VALUE!")
                                 result.AddResult(Ei.Text <> "#NAME?")
@@ -260,7 +259,7 @@ Public Class Q1_20
                                     Exit Do
                                 End If
                             ElseIf Regex.IsMatch(E4target.Formula, regParam_TEXT_QUOTE_RNG3) Then
-                                Dim regParam_TEXT_QUOTE_RNG3_Ei As String = "=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",B" & i.ToString & ",\[\@販売単価]\)"
+                                Dim regParam_TEXT_QUOTE_RNG3_Ei As String = "^=TEXTJOIN\("""",[0-9][0-9]*,""ご注文商品-"",B" & i.ToString & ",\[\@販売単価]\)$"
                                 result.AddResult(Regex.IsMatch(Ei.Formula, regParam_TEXT_QUOTE_RNG3_Ei))
                                 result.AddResult(Ei.Text <> "#VALUE!")
                                 result.AddResult(Ei.Text <> "#NAME?")
@@ -268,7 +267,7 @@ Public Class Q1_20
                                     Exit Do
                                 End If
                             ElseIf Regex.IsMatch(E4target.Formula, regParam_TEXT_RNG2) Then
-                                Dim regParam_TEXT_RNG2_Ei As String = "=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,D" & i.ToString & "\)"
+                                Dim regParam_TEXT_RNG2_Ei As String = "^=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",\[\@商品型番]\,D" & i.ToString & "\)$"
                                 result.AddResult(Regex.IsMatch(Ei.Formula, regParam_TEXT_RNG2_Ei))
                                 result.AddResult(Ei.Text <> "#VALUE!")
                                 result.AddResult(Ei.Text <> "#NAME?")
@@ -276,7 +275,7 @@ Public Class Q1_20
                                     Exit Do
                                 End If
                             ElseIf Regex.IsMatch(E4target.Formula, regParam_TEXT_RNG3) Then
-                                Dim regParam_TEXT_RNG3_Ei As String = "=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",B" & i.ToString & ",\[\@販売単価]\)"
+                                Dim regParam_TEXT_RNG3_Ei As String = "^=TEXTJOIN\(,[0-9][0-9]*,""ご注文商品-"",B" & i.ToString & ",\[\@販売単価]\)$"
                                 result.AddResult(Regex.IsMatch(Ei.Formula, regParam_TEXT_RNG3_Ei))
                                 result.AddResult(Ei.Text <> "#VALUE!")
                                 result.AddResult(Ei.Text <> "#NAME?")

@@ -23,7 +23,7 @@ Public Class Q1_28
 
                 If ws.Range("G4 : G44").FormatConditions.Count > 0 Then
 
-                    Dim ic As Excel.IconSetCondition = CType(ws.Range("G4：G44").FormatConditions(1), Excel.IconSetCondition)
+                    Dim ic As Excel.IconSetCondition = CType(ws.Range("G4:G44").FormatConditions(1), Excel.IconSetCondition)
                     Dim icSet As Excel.IconSet = CType(ic.IconSet, Excel.IconSet)
 
                     ' The rule must apply to exactly G4:G44, not to a larger or smaller range.

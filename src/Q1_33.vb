@@ -36,17 +36,14 @@ Public Class Q1_33
                         ' The chart shape's OLE object is its ChartObject, which holds the Chart.
                         Dim objChartObj As ChartObject = ws.Shapes.Item(1).OLEFormat.Object
                         Dim objChart As Excel.Chart = objChartObj.Chart
-                        Dim axisY As Excel.Axis = objChart.Axes(XlAxisType.xlValue)
                         Dim colSeries As SeriesCollection = objChart.SeriesCollection
                         result.AddResult(objChart.HasTitle) 'HasTitle
                         result.AddResult(objChart.HasLegend) 'HasLegend
                         ' The legend must be on the right.
                         result.AddResult(objChart.Legend.Position = XlLegendPosition.xlLegendPositionRight) 'Legend.Position
 
-                        ' If an axis is missing, Axes raises an error, and the Catch records it as
-                        ' a failure.
-                        result.AddResult(Not IsNothing(objChart.Axes(XlAxisType.xlCategory, XlAxisGroup.xlPrimary)))
-                        result.AddResult(Not IsNothing(objChart.Axes(XlAxisType.xlValue, XlAxisGroup.xlPrimary)))
+                        ' A pie chart has no axes (asking for one throws).
+                        result.AddResult(objChart.Axes.Count = 0)
 
                         'ShowCategoryName false, ShowPercentage true
                         For Each objSeries As Series In colSeries

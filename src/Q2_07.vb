@@ -44,7 +44,7 @@ Public Class Q2_07
 
                         ' C12 is compared as its stored serial value, so the cell's display format
                         ' does not matter.
-                        result.AddResult(CStr(oSheet.Range("C12").Formula) = "44958")
+                        result.AddResult(CStr(oSheet.Range("C12").Value2) = "44958")
 
                         result.AddResult(CStr(oSheet.Range("D12").Formula) = "J0030")
 

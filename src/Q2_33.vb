@@ -34,8 +34,8 @@ Public Class Q2_33
                 retv.AddResult(chart.HasTitle)
                 retv.AddResult(Not chart.HasLegend)
 
-                retv.AddResult(Not IsNothing(chart.Axes(XlAxisType.xlCategory, XlAxisGroup.xlPrimary)))
-                retv.AddResult(Not IsNothing(chart.Axes(XlAxisType.xlValue, XlAxisGroup.xlPrimary)))
+                ' A pie chart has no axes (asking for one throws).
+                retv.AddResult(chart.Axes.Count = 0)
 
                 ' Every series needs data labels placed at best fit with percentages shown; a
                 ' series without labels fails.

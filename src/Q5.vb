@@ -415,6 +415,7 @@ Public Class Q5_19
                         subResult.AddResult(sheet.Shapes.Item(1).Visible = Microsoft.Office.Core.MsoTriState.msoTrue) '値を出力　表示されているかのチェック
                         Dim chartObj As Excel.Chart = CType(sheet.Shapes.Item(1).OLEFormat.Object, Excel.ChartObject).Chart
                         Dim ax As Excel.Axis = chartObj.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
+                        subResult.AddResult(chartObj.ChartType = Excel.XlChartType.xlColumnClustered)
                         ' Plotting by columns means each column of the source range becomes a
                         ' series.
                         subResult.AddResult(chartObj.PlotBy = Excel.XlRowCol.xlColumns) '値を出力　縦横の選択

@@ -144,4 +144,19 @@ Public Class MarkingExam1Tests
             File.Delete(halfWidth)
         End Try
     End Sub
+
+    ''' <summary>Q1_19: portrait with the 広い preset margins (1 inch, header and footer 0.5 inch); 標準 is wrong.</summary>
+    <Theory>
+    <InlineData(72, 72, 36, True)>
+    <InlineData(50.4, 54, 21.599999999999998, False)>
+    Public Sub WideMarginsMarkRight(ByVal side As Double, ByVal topBottom As Double, ByVal headerFooter As Double, ByVal expected As Boolean)
+        Assert.Equal(expected, MarkTask(1, 19, Sub(wb)
+                                                   With AddSheet(wb, "商品一覧").PageSetup
+                                                       .Orientation = XlPageOrientation.xlPortrait
+                                                       .LeftMargin = side : .RightMargin = side
+                                                       .TopMargin = topBottom : .BottomMargin = topBottom
+                                                       .HeaderMargin = headerFooter : .FooterMargin = headerFooter
+                                                   End With
+                                               End Sub))
+    End Sub
 End Class

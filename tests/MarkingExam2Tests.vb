@@ -144,4 +144,45 @@ Public Class MarkingExam2Tests
         Assert.True(MarkTask(2, 26, stage("<>*表参道*"), sourceFile:=noTablePart))
         Assert.False(MarkTask(2, 26, stage("<>*広尾*"), sourceFile:=noTablePart))
     End Sub
+
+    ''' <summary>The inserted row: C12 holds a date, compared by its serial number whatever its format.</summary>
+    <Fact>
+    Public Sub InsertedRowHoldsTheDate()
+        Dim stage = Function(day As Integer) CType(Sub(wb As Workbook)
+                                                      Dim ws = AddSheet(wb, "売上一覧")
+                                                      ws.ListObjects.Add(Source:=ws.Range("B3:H256"))
+                                                      ws("B12").Value = 9
+                                                      ws("C12").Value = New Date(2023, 2, day)
+                                                      ws("C12").NumberFormat = "m月d日"
+                                                      ws("D12").Value = "J0030"
+                                                      ws("E12").Value = "ミックスジュース"
+                                                      ws("F12").Value = 700
+                                                      ws("G12").Value = 22
+                                                      ws("H12").Formula = "=[@価格]*[@数量]"
+                                                      ws("J12").Value = "J0030"
+                                                      ws("K12").Value = "ミックスジュース"
+                                                  End Sub, Action(Of Workbook))
+        Assert.True(MarkTask(2, 7, stage(1)))
+        Assert.False(MarkTask(2, 7, stage(2)))
+    End Sub
+
+    ''' <summary>A pie chart has no axes (asking for one throws, as in Excel): a right pie chart is marked right.</summary>
+    <Fact>
+    Public Sub PieChartIsMarkedRight()
+        Dim stage = Function(percentage As Boolean) CType(Sub(wb As Workbook)
+                                                             AddSheet(wb, "売上")
+                                                             Dim chart As Chart = wb.Sheets.Add(Type:=XlSheetType.xlChart)
+                                                             chart.Name = "支店別売上グラフ"
+                                                             chart.ChartType = XlChartType.xlPie
+                                                             chart.HasTitle = True
+                                                             chart.ChartTitle.Text = "支店別売上"
+                                                             chart.HasLegend = False
+                                                             Dim s = chart.SeriesCollection.NewSeries()
+                                                             s.HasDataLabels = True
+                                                             s.DataLabels.Position = XlDataLabelPosition.xlLabelPositionBestFit
+                                                             s.DataLabels.ShowPercentage = percentage
+                                                         End Sub, Action(Of Workbook))
+        Assert.True(MarkTask(2, 33, stage(True)))
+        Assert.False(MarkTask(2, 33, stage(False)))
+    End Sub
 End Class

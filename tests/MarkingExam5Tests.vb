@@ -148,4 +148,12 @@ Public Class MarkingExam5Tests
         app.CloseOffice()
         Return quest.IsMarked AndAlso quest.IsRight
     End Function
+
+    ''' <summary>Q5_19: one clustered column chart plotted by columns; a chart of another type is wrong.</summary>
+    <Theory>
+    <InlineData(XlChartType.xlColumnClustered, True)>
+    <InlineData(XlChartType.xlLine, False)>
+    Public Sub ClusteredColumnChartIsAsked(ByVal type As XlChartType, ByVal expected As Boolean)
+        Assert.Equal(expected, MarkTask(5, 19, Sub(wb) AddSheet(wb, "利用料").ChartObjects.Add(0, 0, 300, 200).Chart.ChartType = type))
+    End Sub
 End Class

@@ -81,7 +81,7 @@ Namespace Microsoft.Office.Interop.Excel
     Public Class _Chart
         Friend ReadOnly Book As Workbook
         Private ReadOnly _isSheet As Boolean
-        Private ReadOnly _axes As New Axes
+        Private ReadOnly _axes As Axes
         Private ReadOnly _series As New SeriesCollection
 
         Public Property Name As String
@@ -98,7 +98,15 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(wb As Workbook, isSheet As Boolean)
             Book = wb
             _isSheet = isSheet
+            _axes = New Axes(Me)
         End Sub
+
+        ''' <summary>A pie or doughnut chart has no axes.</summary>
+        Friend ReadOnly Property HasNoAxes As Boolean
+            Get
+                Return ChartType = XlChartType.xlPie OrElse ChartType = XlChartType.xlDoughnut
+            End Get
+        End Property
 
         Public ReadOnly Property Index As Integer
             Get
@@ -127,8 +135,9 @@ Namespace Microsoft.Office.Interop.Excel
             Return _axes
         End Function
 
-        ''' <summary>The axis of that type and group (made on first use).</summary>
+        ''' <summary>The axis of that type and group (made on first use); a chart without axes throws, as in Excel.</summary>
         Public Function Axes(Type As Object, Optional AxisGroup As XlAxisGroup = XlAxisGroup.xlPrimary) As Axis
+            If HasNoAxes Then Throw New System.Runtime.InteropServices.COMException("Method 'Axes' of object '_Chart' failed.", &H800A03EC)
             Dim key = CInt(Type) * 10 + AxisGroup
             If Not _axes.Map.ContainsKey(key) Then _axes.Map(key) = New Axis
             Return _axes.Map(key)
@@ -169,6 +178,18 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class Axes
         Friend ReadOnly Map As New Dictionary(Of Integer, Axis)
+        Private ReadOnly _chart As _Chart
+
+        Friend Sub New(chart As _Chart)
+            _chart = chart
+        End Sub
+
+        ''' <summary>None on a chart without axes; else the primary category and value axes and those made since.</summary>
+        Public ReadOnly Property Count As Integer
+            Get
+                Return If(_chart.HasNoAxes, 0, Map.Keys.Union({CInt(XlAxisType.xlCategory) * 10 + XlAxisGroup.xlPrimary, CInt(XlAxisType.xlValue) * 10 + XlAxisGroup.xlPrimary}).Count())
+            End Get
+        End Property
     End Class
 
     Public Class Axis

@@ -431,6 +431,14 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ''' <summary>The Value, a date as its serial number.</summary>
+        Public ReadOnly Property Value2 As Object
+            Get
+                Dim v As Object = Value
+                Return If(TypeOf v Is Date, CDate(v).ToOADate(), v)
+            End Get
+        End Property
+
         ''' <summary>As set; else the text of the Value ("" when empty).</summary>
         Public Property Text As Object
             Get
