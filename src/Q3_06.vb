@@ -13,7 +13,7 @@ Public Class Q3_06
     ''' </summary>
     Public Overrides Sub BeforeOpen(Optional ByVal isRestore As Boolean = False)
         _Excel.CloseOffice(False)
-        MyBase.BeforeOpen()
+        MyBase.BeforeOpen(isRestore)
     End Sub
 
     ''' <summary>

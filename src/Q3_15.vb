@@ -10,10 +10,9 @@ Public Class Q3_15
 
     ''' <summary>起動前処理</summary>
     Public Overrides Sub BeforeOpen(Optional ByVal isRestore As Boolean = False)
-        ' Office is closed before the base open runs. isRestore is not passed on, so the base call
-        ' always uses its own default.
+        ' Office is closed before the base open runs.
         _Excel.CloseOffice()
-        MyBase.BeforeOpen()
+        MyBase.BeforeOpen(isRestore)
 
     End Sub
 

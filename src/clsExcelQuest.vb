@@ -429,8 +429,10 @@ Public MustInherit Class clsExcelQuest
 
             myres.AddResult(CompBorder(object1.Item(xl.XlBordersIndex.xlEdgeTop),
                                        object2.Item(xl.XlBordersIndex.xlEdgeTop)))
-            myres.AddResult(CompBorder(object1.Item(xl.XlBordersIndex.xlEdgeTop),
-                                       object2.Item(xl.XlBordersIndex.xlEdgeTop)))
+            myres.AddResult(CompBorder(object1.Item(xl.XlBordersIndex.xlDiagonalDown),
+                                       object2.Item(xl.XlBordersIndex.xlDiagonalDown)))
+            myres.AddResult(CompBorder(object1.Item(xl.XlBordersIndex.xlDiagonalUp),
+                                       object2.Item(xl.XlBordersIndex.xlDiagonalUp)))
             myres.AddResult(CompBorder(object1.Item(xl.XlBordersIndex.xlEdgeBottom),
                                        object2.Item(xl.XlBordersIndex.xlEdgeBottom)))
             myres.AddResult(CompBorder(object1.Item(xl.XlBordersIndex.xlEdgeLeft),
@@ -987,12 +989,10 @@ Public MustInherit Class clsExcelQuest
 
     Public Overrides Sub AfterOpen(Optional isRestore As Boolean = False)
 
-        ' _AutoComplete only picks up True and is never cleared here. Once AutoComplete was on at
-        ' any AfterOpen, BeforeClose turns it back on, even if it was off at a later open.
         MyBase.AfterOpen()
 
         'オープン後に保存する内容
-        If _Excel.App.EnableAutoComplete Then _AutoComplete = _Excel.App.EnableAutoComplete
+        _AutoComplete = _Excel.App.EnableAutoComplete
         _Excel.App.EnableAutoComplete = False
 
         _EscEvaluateToError = _Excel.App.ErrorCheckingOptions.EvaluateToError

@@ -70,10 +70,12 @@ Public Class clsExcelWindow
         Try
             ' Deleting the file first lets SaveAs write without an overwrite prompt. Only the
             ' first workbook is saved, but all are closed.
-            If IO.File.Exists(fileName) Then IO.File.Delete(fileName)
             If Not _Excel Is Nothing Then
+                If IO.File.Exists(fileName) Then IO.File.Delete(fileName)
                 _Excel.Workbooks.Item(1).SaveAs(fileName) ' 第2引数以降を省略すると、警告メッセージのダイアログが表示される
                 _Excel.Workbooks.Close()
+            Else
+                result = False
             End If
         Catch ex As Exception
             result = False
@@ -122,7 +124,9 @@ Public Class clsExcelWindow
         Dim rect As Rectangle = Windows.Forms.Screen.PrimaryScreen.WorkingArea
         ' If the options key is missing or cannot be opened for writing, nothing is saved and the
         ' restore step also does nothing.
-        If IsNothing(My.Computer.Registry.CurrentUser.OpenSubKey(clsMos.OfficeOptionsKey, True)) Then Exit Sub
+        Dim optionsKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(clsMos.OfficeOptionsKey, True)
+        If IsNothing(optionsKey) Then Exit Sub
+        optionsKey.Close()
 
         ' These values are put back after close. Nothing means the value was absent, and it will
         ' be deleted then.
@@ -170,7 +174,9 @@ Public Class clsExcelWindow
     Protected Overrides Sub _RestorePropertiesAfterClose()
         ' Runs after close so the layout written before open is replaced by the saved values, or
         ' removed if none existed.
-        If Not IsNothing(My.Computer.Registry.CurrentUser.OpenSubKey(clsMos.OfficeOptionsKey, True)) Then
+        Dim optionsKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(clsMos.OfficeOptionsKey, True)
+        If Not IsNothing(optionsKey) Then
+            optionsKey.Close()
 
             If Not IsNothing(_EscRegMaximized) Then
                 clsCommon.SetRegValue(clsMos.OfficeOptionsKey, "Maximized", _EscRegMaximized, Microsoft.Win32.RegistryValueKind.DWord)

@@ -250,18 +250,21 @@ Public Class clsMos
         ' The result stays False when anything fails: Excel cannot start, the bar name is unknown,
         ' or the read throws. A caller cannot tell a hidden bar from a failure.
         Dim chkFLG As Boolean = False
+        Dim excel As Microsoft.Office.Interop.Excel.Application = Nothing
         Try
-            Dim excel As Microsoft.Office.Interop.Excel.Application
             ' An empty server name starts Excel locally. Each call starts a fresh instance, so
             ' calling this often is costly.
             excel = CType(CreateObject("Excel.Application.16", ""), Microsoft.Office.Interop.Excel.Application)
             chkFLG = excel.Application.CommandBars.Item(cmdName).Visible
-            ' Quit ends the Excel instance and FinalReleaseComObject drops the COM reference. Both
-            ' run only when the lines above succeed; an exception jumps past them to the empty
-            ' Catch.
-            excel.Quit()
-            Runtime.InteropServices.Marshal.FinalReleaseComObject(excel)
         Catch ex As Exception
+        Finally
+            ' Quit ends the Excel instance and FinalReleaseComObject drops the COM reference, also
+            ' when the read failed.
+            Try
+                excel.Quit()
+                Runtime.InteropServices.Marshal.FinalReleaseComObject(excel)
+            Catch ex As Exception
+            End Try
         End Try
 
         Return chkFLG
@@ -273,17 +276,20 @@ Public Class clsMos
     ''' <param name="cmdName"></param>
     ''' <param name="blnVisible"></param>
     Public Shared Sub setCmdbarDispStatus(cmdName As String, blnVisible As Boolean)
+        Dim excel As Microsoft.Office.Interop.Excel.Application = Nothing
         Try
-            Dim excel As Microsoft.Office.Interop.Excel.Application
             excel = CType(CreateObject("Excel.Application.16", ""), Microsoft.Office.Interop.Excel.Application)
             ' The change is made in a fresh Excel instance that is quit right after. All errors
             ' are swallowed, so the caller gets no signal that the setting failed.
             excel.Application.CommandBars.Item(cmdName).Visible = blnVisible
-            ' As in getCmdbarDispStatus, Quit and the release are skipped when the line above
-            ' throws.
-            excel.Quit()
-            Runtime.InteropServices.Marshal.FinalReleaseComObject(excel)
         Catch ex As Exception
+        Finally
+            ' As in getCmdbarDispStatus, Excel is quit and released also when the line above throws.
+            Try
+                excel.Quit()
+                Runtime.InteropServices.Marshal.FinalReleaseComObject(excel)
+            Catch ex As Exception
+            End Try
         End Try
     End Sub
 

@@ -41,6 +41,9 @@ Public Class ExcelQuestTests
         Assert.Equal(0, app.Workbooks.Count)
         _Window.CloseOffice()
         Assert.Null(_Window.App)
+        ' With Excel closed there is nothing to save: the file stays as it was.
+        Assert.False(_Window.SaveFile(path))
+        Assert.Equal("book", File.ReadAllText(path))
     End Sub
 
     <Fact>
@@ -80,6 +83,8 @@ Public Class ExcelQuestTests
         Assert.False(clsExcelQuest.CompFont(ws.Range("B2:B3").Font, ws.Range("C2:C3").Font))
         ws.Range("E2:E3").Borders(Excel.XlBordersIndex.xlInsideHorizontal).LineStyle = Excel.XlLineStyle.xlContinuous
         Assert.False(clsExcelQuest.CompBorders(ws.Range("E2:E3").Borders, ws.Range("F2:F3").Borders))
+        ws.Range("G2").Borders(Excel.XlBordersIndex.xlDiagonalUp).LineStyle = Excel.XlLineStyle.xlContinuous
+        Assert.False(clsExcelQuest.CompBorders(ws.Range("G2").Borders, ws.Range("H2").Borders))
     End Sub
 
     <Fact>
