@@ -99,6 +99,8 @@ Namespace Microsoft.Office.Interop.Excel
             Book = wb
             _isSheet = isSheet
             _axes = New Axes(Me)
+            Axes(XlAxisType.xlCategory)
+            Axes(XlAxisType.xlValue)
         End Sub
 
         ''' <summary>A pie or doughnut chart has no axes.</summary>
@@ -187,7 +189,7 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>None on a chart without axes; else the primary category and value axes and those made since.</summary>
         Public ReadOnly Property Count As Integer
             Get
-                Return If(_chart.HasNoAxes, 0, Map.Keys.Union({CInt(XlAxisType.xlCategory) * 10 + XlAxisGroup.xlPrimary, CInt(XlAxisType.xlValue) * 10 + XlAxisGroup.xlPrimary}).Count())
+                Return If(_chart.HasNoAxes, 0, Map.Count)
             End Get
         End Property
     End Class
