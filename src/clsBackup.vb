@@ -213,8 +213,7 @@ Public Class clsBackup
             ' the previous backup instead of adding to it.
             rootNode.RemoveAll()
             ' 試験の結果ノードを生成する
-            Dim fExam As clsExam = exam
-            Dim examNode As XmlElement = fExam.GetResultXml(xmlDoc, True)
+            Dim examNode As XmlElement = exam.GetResultXml(xmlDoc, True)
             rootNode.AppendChild(examNode)
             ' 問題データコンテナーのノードを生成する
             Dim questContainerNode As XmlElement = xmlDoc.CreateElement("questContainer")

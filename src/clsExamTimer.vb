@@ -127,11 +127,11 @@ Public Class clsExamTimer
             If _MaxViewTime < allSec Then allSec = _MaxViewTime
         End If
 
-        Dim hh, mm, ss, surplusMin As Long
+        Dim hh, mm, ss, surplusSec As Long
         hh = Fix(Math.Abs(allSec) / 3600)
-        surplusMin = CLng(Math.Abs(allSec) Mod 3600)
-        mm = Fix(Math.Abs(surplusMin) / 60)
-        ss = CLng(Math.Abs(surplusMin) Mod 60)
+        surplusSec = CLng(Math.Abs(allSec) Mod 3600)
+        mm = Fix(Math.Abs(surplusSec) / 60)
+        ss = CLng(Math.Abs(surplusSec) Mod 60)
 
         ' Both formats are ten characters wide, so the label keeps its width when the minus sign
         ' appears.
@@ -148,11 +148,11 @@ Public Class clsExamTimer
         allSec = _GetPassedSecond()
         If _MaxViewTime < allSec Then allSec = _MaxViewTime
 
-        Dim hh, mm, ss, surplusMin As Long
+        Dim hh, mm, ss, surplusSec As Long
         hh = Fix(allSec / 3600)
-        surplusMin = CLng(allSec Mod 3600)
-        mm = Fix(surplusMin / 60)
-        ss = CLng(surplusMin Mod 60)
+        surplusSec = CLng(allSec Mod 3600)
+        mm = Fix(surplusSec / 60)
+        ss = CLng(surplusSec Mod 60)
 
         GetResultTimeString = String.Format("{0:00}:{1:00}:{2:00}", hh, mm, ss)
 

@@ -145,7 +145,7 @@ Public MustInherit Class clsExcelQuest
 
         Dim result As New StringBuilder(str)
 
-        Dim tmpChars As Boolean = False
+        Dim inQuotes As Boolean = False
 
         ' The scan runs backwards so that Remove never shifts characters not yet visited. Each
         ' double quote flips the in-literal state, so spaces inside string literals are kept. =A1
@@ -154,10 +154,10 @@ Public MustInherit Class clsExcelQuest
         For i = result.Length - 1 To 0 Step -1
 
             If result(i) = """" Then
-                tmpChars = Not tmpChars
+                inQuotes = Not inQuotes
             Else
 
-                If Not tmpChars Then
+                If Not inQuotes Then
                     If result(i) = " " Then
                         result.Remove(i, 1)
                     End If
@@ -934,7 +934,7 @@ Public MustInherit Class clsExcelQuest
 
     Private _EscapeErrorCheck As New clsCommon.EscapeRegValue
     Private _EscapeMacroSecurity As New clsCommon.EscapeRegValue
-    Private _EscapeVbaAcess As New clsCommon.EscapeRegValue
+    Private _EscapeVbaAccess As New clsCommon.EscapeRegValue
     Private _CustomMargin As New CustomMargin
 
     Public Overrides Sub BeforeOpen(Optional isRestore As Boolean = False)
@@ -947,10 +947,10 @@ Public MustInherit Class clsExcelQuest
 
         _EscapeErrorCheck.Escape(clsMos.OfficeErrorCheckingKey, "NumberAsText", RegistryValueKind.DWord)
         _EscapeMacroSecurity.Escape(clsMos.OfficeSecurityKey, "VBAWarnings", RegistryValueKind.DWord)
-        _EscapeVbaAcess.Escape(clsMos.OfficeSecurityKey, "AccessVBOM", RegistryValueKind.DWord)
+        _EscapeVbaAccess.Escape(clsMos.OfficeSecurityKey, "AccessVBOM", RegistryValueKind.DWord)
 
         clsCommon.SetRegValue(clsMos.OfficeErrorCheckingKey, "NumberAsText", True, RegistryValueKind.DWord)
-        clsCommon.SetRegValue("Software\Microsoft\Office\16.0\Excel\Security", "AccessVBOM", True, RegistryValueKind.DWord)
+        clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "AccessVBOM", True, RegistryValueKind.DWord)
 
         _CustomMargin.Escape(True)
 
@@ -1025,8 +1025,8 @@ Public MustInherit Class clsExcelQuest
         End If
 
 
-        If Not IsNothing(_EscapeVbaAcess) Then
-            clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "AccessVBOM", _EscapeVbaAcess, RegistryValueKind.DWord)
+        If Not IsNothing(_EscapeVbaAccess) Then
+            clsCommon.SetRegValue(clsMos.OfficeSecurityKey, "AccessVBOM", _EscapeVbaAccess, RegistryValueKind.DWord)
         Else
             clsCommon.DeleteRegValue(clsMos.OfficeSecurityKey, "AccessVBOM")
         End If
@@ -1094,8 +1094,7 @@ Public MustInherit Class clsExcelQuest
                 Dim regValue As Object = regKey.GetValue(key)
 
                 If Not IsNothing(regValue) Then
-                    Dim tmpValue As Long = CType(regValue, Long)
-                    _TmpRegValueList.Add(key, tmpValue)
+                    _TmpRegValueList.Add(key, CType(regValue, Long))
                     'クリア指定があれば削除する
                     If isClear Then
                         regKey.DeleteValue(key)
@@ -1168,12 +1167,12 @@ Public MustInherit Class clsExcelQuest
         Dim existUserSettingsTemp = False
 
 
-        Dim userFileFullNameReg As String = "SOFTWARE\Microsoft\Office\16.0\Common\Toolbars\Excel"
-        Dim userFileFullNameReg2 As String = "SOFTWARE\Microsoft\Office\16.0\Common"
+        Dim quickAccessToolbarStyleKey As String = "SOFTWARE\Microsoft\Office\16.0\Common\Toolbars\Excel"
+        Dim quickAccessToolbarStyleKey2 As String = "SOFTWARE\Microsoft\Office\16.0\Common"
 
         '現在のレジストリキーの値取得
-        Dim regValue As Object = clsCommon.GetRegValue(userFileFullNameReg, "QuickAccessToolbarStyle")
-        Dim regValue2 As Object = clsCommon.GetRegValue(userFileFullNameReg2, "EnableComingSoon")
+        Dim regValue As Object = clsCommon.GetRegValue(quickAccessToolbarStyleKey, "QuickAccessToolbarStyle")
+        Dim regValue2 As Object = clsCommon.GetRegValue(quickAccessToolbarStyleKey2, "EnableComingSoon")
 
         ' During the exam the user's own settings are backed up under the history folder. After
         ' ExamEnd they are looked for in the desktop study folder. The user backup is written only
@@ -1243,23 +1242,23 @@ Public MustInherit Class clsExcelQuest
         Else
             length = CStr(num).Length
         End If
-        Dim HextStr As String = ""
+        Dim hexStr As String = ""
         ' Builds a hex string from the decimal digits of num, read right to left, and forces the
         ' third digit from the right to "5". For num = 2 this gives "502", so 0x502 = 1282 is
         ' written. For num = 1234 the hundreds digit is replaced, giving "1534", so 0x1534 = 5428
         ' is written.
         For i As Integer = 1 To length
             If i = 3 Then
-                HextStr = "5" & HextStr
+                hexStr = "5" & hexStr
             ElseIf CStr(num).Length < i Then
-                HextStr = "0" & HextStr
+                hexStr = "0" & hexStr
             Else
-                HextStr = CStr(num).Substring(CStr(num).Length - i, 1) & HextStr
+                hexStr = CStr(num).Substring(CStr(num).Length - i, 1) & hexStr
             End If
         Next
-        ' ToInt32 reads HextStr as base 16. The result is handed on as decimal text, not as a
+        ' ToInt32 reads hexStr as base 16. The result is handed on as decimal text, not as a
         ' number.
-        Dim dec As String = System.Convert.ToString(System.Convert.ToInt32(HextStr, 16), 10)
+        Dim dec As String = System.Convert.ToString(System.Convert.ToInt32(hexStr, 16), 10)
         clsCommon.SetRegValue(quickAccessToolbarStyleKey, "QuickAccessToolbarStyle", dec, RegistryValueKind.DWord)
     End Sub
 

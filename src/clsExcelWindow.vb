@@ -104,11 +104,11 @@ Public Class clsExcelWindow
             ' Always item 1, because each close shifts the remaining workbooks down. Indexing by
             ' idx would skip books and run past the end.
             For idx As Integer = 1 To cnt
-                Dim wd As Excel.Workbook = _Excel.Workbooks.Item(1)
+                Dim wb As Excel.Workbook = _Excel.Workbooks.Item(1)
                 _CanClose = True
-                wd.Close(False)
-                _Release(wd)
-                wd = Nothing
+                wb.Close(False)
+                _Release(wb)
+                wb = Nothing
             Next
             GC.Collect() ' ガーベジコレクション実行
             GC.WaitForPendingFinalizers() ' ファイナライザの処理が終わるまで待機

@@ -63,16 +63,12 @@ Public MustInherit Class clsMosBase
         Return String.Format("mogi{0}{1}", examNo, ext)
     End Function
     Public Shared Function ExamFileName(sourceFileName As String, examNo As Short, categoryNo As Short) As String
-        Dim exam = fomStartMenu.Exam
-        Dim categoryName As String = String.Format("{0}-{0:D2}", examNo, categoryNo)
         Dim ext As String = System.IO.Path.GetExtension(sourceFileName)
         ' Example: examNo 3, categoryNo 7, source "a.xlsx" gives "mogi3-07.xlsx".
         Return String.Format("mogi{0}-{1:D2}{2}", examNo, categoryNo, ext)
     End Function
 
     Public Shared Function ExamFileNameNew(sourceFileName As String, examNo As Short, categoryNo As Short) As String
-        Dim exam = fomStartMenu.Exam
-        Dim categoryName As String = String.Format("{0}-{0:D2}", examNo, categoryNo)
         Dim ext As String = System.IO.Path.GetExtension(sourceFileName)
         ' Example: the same inputs give "mogi3-project7.xlsx"; the category is not zero-padded
         ' here.
@@ -122,12 +118,12 @@ Public MustInherit Class clsMosBase
         Dim ret As Boolean = True
         Threading.Thread.Sleep(500)
         Try
-            Dim fomqueue As Queue = New Queue()
-            fomqueue.Enqueue(path)
+            Dim folderQueue As Queue = New Queue()
+            folderQueue.Enqueue(path)
 
-            While fomqueue.Count > 0
-                Dim fom As String = fomqueue.Dequeue()
-                For Each Str As String In IO.Directory.GetFiles(fom)
+            While folderQueue.Count > 0
+                Dim folder As String = folderQueue.Dequeue()
+                For Each Str As String In IO.Directory.GetFiles(folder)
                     Try
                         IO.File.Delete(Str)
                     Catch ex As Exception
@@ -135,7 +131,7 @@ Public MustInherit Class clsMosBase
                     End Try
                 Next
 
-                For Each DirName As String In IO.Directory.GetDirectories(fom)
+                For Each DirName As String In IO.Directory.GetDirectories(folder)
                     Try
                         clsMosBase._DeleteDirectory(DirName)
                     Catch ex As Exception
@@ -145,7 +141,7 @@ Public MustInherit Class clsMosBase
                 Threading.Thread.Sleep(100)
                 ' After a 100 ms pause, anything still present counts as failure even when no
                 ' delete threw.
-                If IO.Directory.GetFiles(fom).Length + IO.Directory.GetDirectories(fom).Length > 0 Then
+                If IO.Directory.GetFiles(folder).Length + IO.Directory.GetDirectories(folder).Length > 0 Then
                     ret = False
                 End If
             End While
@@ -229,7 +225,6 @@ Public MustInherit Class clsMosBase
 
 
         Public Function Open() As Boolean
-            Dim ret As Boolean
             Dim OfficeStudyPath As String = ""
             Dim backupPath As String = ""
             OfficeStudyPath = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
@@ -285,8 +280,7 @@ Public MustInherit Class clsMosBase
         Public Function Close() As Boolean
             Try
                 If Process.GetProcessesByName("glcnd").Length > 0 Then
-                    Dim processName As String = "glcnd.exe"
-                    NativeMethods.ECISKUtilKillProcess(processName)
+                    NativeMethods.ECISKUtilKillProcess("glcnd.exe")
                     System.Threading.Thread.Sleep(1000)
                 End If
                 If IO.Directory.Exists(_DocumentPath) Then
