@@ -181,7 +181,6 @@ Public Class Q1_03
             logger.Info("QE01")
             Dim idx As Integer = findSheetNumber("進捗管理")
             If idx > 0 Then
-                Dim book As Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim WS As Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets(idx)
                 ' Shapes that are not charts add no result.
                 If WS.Shapes.Count > 0 Then

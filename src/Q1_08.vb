@@ -13,7 +13,6 @@ Public Class Q1_08
             logger.Info("QE01")
             intIndex = Me.findSheetNumber("プログラム詳細")
             If intIndex > 0 Then
-                Dim oWb = _Excel.App.ActiveWorkbook()
                 Dim wSheet As Excel._Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(intIndex), Excel._Worksheet)
                 If wSheet.ListObjects.Count > 0 Then
                     ' Only the first table on the sheet is checked, even if the sheet has more.

@@ -21,7 +21,6 @@ Public Class Q1_14
             logger.Info("QE01")
             Dim sheetnumber As Integer = Me.findSheetNumber("売上一覧")
             If sheetnumber > 0 Then
-                Dim targetSheet As Excel._Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(sheetnumber), Excel._Worksheet)
                 Dim sls As Excel.PageSetup = CType(_Excel.App.ActiveWorkbook.Sheets(sheetnumber), Excel._Worksheet).PageSetup
                 result.AddResult(sls.CenterHeader = "&B 機密&B")
                 result.AddResult(sls.RightHeader = "&P ページ")

@@ -24,8 +24,7 @@ Public Class Q1_18
             Dim idx As Integer = findSheetNumber("店舗別売上")
             Dim ws As Worksheet = DirectCast(_Excel.App.ActiveWorkbook.Sheets(idx), Worksheet)
 
-            Dim um = DirectCast(ws.Shapes.Item(1).OLEFormat.Object, ChartObject)
-            Dim cht As Chart = um.Chart
+            Dim cht As Chart = DirectCast(ws.Shapes.Item(1).OLEFormat.Object, ChartObject).Chart
             ' Clears the chart selection by selecting a worksheet cell, so the workbook is
             ' left with a cell selected rather than the chart.
             If _Excel.App.ActiveChart IsNot Nothing Then

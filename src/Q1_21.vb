@@ -18,7 +18,6 @@ Public Class Q1_21
             Dim sheet_no As Integer = findSheetNumber("利用状況")
             If sheet_no > 0 Then
                 With _Excel.App.ActiveWorkbook
-                    Dim ws As Excel._Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(sheet_no), Excel._Worksheet)
                     For no As Integer = 1 To .Names.Count
                         ' Option Compare Text makes these comparisons case-insensitive. Only the
                         ' first name with this reference is judged.

@@ -20,7 +20,6 @@ Public Class Q1_22
 
             Dim sheet_no As Integer = findSheetNumber("利用状況")
             If sheet_no > 0 Then
-                Dim ws As Excel._Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(sheet_no), Excel._Worksheet)
                 Dim pageSetup As Excel.PageSetup = CType(_Excel.App.ActiveWorkbook.Sheets(sheet_no), Excel._Worksheet).PageSetup
                 Dim pbreak_v As Excel.VPageBreaks = CType(_Excel.App.ActiveWorkbook.Sheets(sheet_no), Excel._Worksheet).VPageBreaks
                 Dim pbreak_h As Excel.HPageBreaks = CType(_Excel.App.ActiveWorkbook.Sheets(sheet_no), Excel._Worksheet).HPageBreaks

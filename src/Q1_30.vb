@@ -22,7 +22,6 @@ Public Class Q1_30
             Dim intSheetNum As Integer = findSheetNumber("案内フォーマット")
 
             If intSheetNum > 0 Then
-                Dim wb As Workbook = _Excel.App.ActiveWorkbook
                 Dim targetSheet As Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(intSheetNum)
 
                 ' Text is the displayed string, so it depends on the cell format. Option Compare

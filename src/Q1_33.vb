@@ -15,7 +15,6 @@ Public Class Q1_33
 
             Dim intSheetNum As Integer = findSheetNumber("支店別売上")
             If intSheetNum > 0 Then
-                Dim wb As Workbook = _Excel.App.ActiveWorkbook
                 Dim ws As Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(intSheetNum)
                 ' Only shapes of chart type are counted. Other shapes on the sheet are ignored.
                 Dim count As Integer = 0
