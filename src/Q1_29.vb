@@ -36,7 +36,7 @@ Public Class Q1_29
                 For Each rootFunc As String In FuncArray
                     For Each rootRe As String In ReArray
                         For Each rootptn As String In ptnArray
-                            If (CStr(ws.Range("I4").Formula) = "=UNIQUE(" + rootFunc.ToString() + rootRe.ToString() + rootptn.ToString() + ")") Then
+                            If (CStr(ws.Range("I4").Formula) = "=UNIQUE(" + rootFunc + rootRe + rootptn + ")") Then
                                 ret.AddResult(True)
                                 If ret.IsRight Then
                                     Exit For
