@@ -52,7 +52,7 @@ Public Class Q1_17
 
             Dim filtersNodes As XmlNodeList = xmlDoc.SelectNodes("//xl:autoFilter/xl:filterColumn/xl:filters", nsMgr)
             Dim filterColumnNodes As XmlNodeList = xmlDoc.SelectNodes("//xl:autoFilter/xl:filterColumn", nsMgr)
-            Dim customridterNodes As XmlNodeList = xmlDoc.SelectNodes("//xl:autoFilter/xl:filterColumn/xl:customFilters", nsMgr)
+            Dim customFiltersNodes As XmlNodeList = xmlDoc.SelectNodes("//xl:autoFilter/xl:filterColumn/xl:customFilters", nsMgr)
 
             If filtersNodes.Count > 0 Then
                 Dim filtersNode1 As XmlNode = filtersNodes(0)
@@ -79,15 +79,15 @@ Public Class Q1_17
                     Else
                         result.AddResult(False)
                     End If
-                ElseIf customridterNodes.Count = 1 Then
-                    Dim customridterNode1 As XmlNode = customridterNodes(0)
+                ElseIf customFiltersNodes.Count = 1 Then
+                    Dim customFiltersNode1 As XmlNode = customFiltersNodes(0)
                     ' In this branch the second filterColumn holds the customFilters, while the
                     ' first holds the discrete filters.
-                    Dim customridterNode2 As XmlNode = filterColumnNodes(1)
-                    result.AddResult(customridterNode2.Attributes("colId").Value = "4")
+                    Dim filterColumnNode2 As XmlNode = filterColumnNodes(1)
+                    result.AddResult(filterColumnNode2.Attributes("colId").Value = "4")
                     ' Only the first condition of the custom filter is inspected.
-                    If customridterNode1.ChildNodes(0).Attributes("operator").Value = "greaterThanOrEqual" Then
-                        result.AddResult(customridterNode1.ChildNodes(0).Attributes("val").Value = "30000")
+                    If customFiltersNode1.ChildNodes(0).Attributes("operator").Value = "greaterThanOrEqual" Then
+                        result.AddResult(customFiltersNode1.ChildNodes(0).Attributes("val").Value = "30000")
                     Else
                         result.AddResult(False)
                     End If
