@@ -16,17 +16,17 @@ Public Class Q1_06
     Public Overrides Sub BeforeProject(ByVal isTask As Boolean)
         'Take out Task!!!
         If isTask = False Then
-            Dim strDotxFile As String = System.IO.Path.Combine(
+            Dim strStudyFolder As String = System.IO.Path.Combine(
                         Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
                         clsMos._StudyDocumentsFolderName,
                         clsMos._StudyFolderName)
             Dim strBackFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
 
-            Dim strPath1 As String = System.IO.Path.Combine(strDotxFile, "イギリス語学留学.pdf")
+            Dim strPath1 As String = System.IO.Path.Combine(strStudyFolder, "イギリス語学留学.pdf")
             Dim strPath2 As String = System.IO.Path.Combine(strBackFolder, "イギリス語学留学.pdf")
             ' The same name is handled twice, once in full-width and once in half-width katakana,
             ' so either spelling of the file is covered.
-            Dim strPath3 As String = System.IO.Path.Combine(strDotxFile, "ｲｷﾞﾘｽ語学留学.pdf")
+            Dim strPath3 As String = System.IO.Path.Combine(strStudyFolder, "ｲｷﾞﾘｽ語学留学.pdf")
             Dim strPath4 As String = System.IO.Path.Combine(strBackFolder, "ｲｷﾞﾘｽ語学留学.pdf")
             If (System.IO.File.Exists(strPath2)) Then
                 System.IO.File.Copy(strPath2, strPath1)
@@ -48,15 +48,15 @@ Public Class Q1_06
             Next
 
             '最終,結果check
-            Dim strDotxFile As String = System.IO.Path.Combine(
+            Dim strStudyFolder As String = System.IO.Path.Combine(
                         Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
                         clsMos._StudyDocumentsFolderName,
                         clsMos._StudyFolderName)
             Dim strBackFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
 
-            Dim strPath1 As String = System.IO.Path.Combine(strDotxFile, "イギリス語学留学.pdf")
+            Dim strPath1 As String = System.IO.Path.Combine(strStudyFolder, "イギリス語学留学.pdf")
             Dim strPath2 As String = System.IO.Path.Combine(strBackFolder, "イギリス語学留学.pdf")
-            Dim strPath3 As String = System.IO.Path.Combine(strDotxFile, "ｲｷﾞﾘｽ語学留学.pdf")
+            Dim strPath3 As String = System.IO.Path.Combine(strStudyFolder, "ｲｷﾞﾘｽ語学留学.pdf")
             Dim strPath4 As String = System.IO.Path.Combine(strBackFolder, "ｲｷﾞﾘｽ語学留学.pdf")
             ' The PDFs are moved to backup only while the exam is still running, so BeforeProject
             ' can restore them for the next question.
@@ -84,7 +84,7 @@ Public Class Q1_06
         End If
     End Sub
     Public Overrides Sub AfterClose()
-        Dim strDotxFile As String = System.IO.Path.Combine(
+        Dim strStudyFolder As String = System.IO.Path.Combine(
                     Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
                     clsMos._StudyDocumentsFolderName,
                     clsMos._StudyFolderName)
@@ -95,8 +95,8 @@ Public Class Q1_06
         _App.CloseOffice(False)
         MyBase.AfterClose()
 
-        Dim strPath1 As String = System.IO.Path.Combine(strDotxFile, "イギリス語学留学.pdf")
-        Dim strPath2 As String = System.IO.Path.Combine(strDotxFile, "ｲｷﾞﾘｽ語学留学.pdf")
+        Dim strPath1 As String = System.IO.Path.Combine(strStudyFolder, "イギリス語学留学.pdf")
+        Dim strPath2 As String = System.IO.Path.Combine(strStudyFolder, "ｲｷﾞﾘｽ語学留学.pdf")
         Dim strPath3 As String = System.IO.Path.Combine(strBackFolder, "イギリス語学留学.pdf")
         Dim strPath4 As String = System.IO.Path.Combine(strBackFolder, "ｲｷﾞﾘｽ語学留学.pdf")
 

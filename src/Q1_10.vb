@@ -23,19 +23,19 @@ Public Class Q1_10
             If sheetnumber > 0 Then
                 Dim targetSheet As Excel._Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(sheetnumber), Excel._Worksheet)
                 For rowNumber As Integer = 1 To 2
-                    Dim rangeA As Excel.Range = targetSheet.Range("B" & rowNumber.ToString)
-                    Dim rangeB As Excel.Range = targetSheet.Range("A" & rowNumber.ToString)
+                    Dim rangeB As Excel.Range = targetSheet.Range("B" & rowNumber.ToString)
+                    Dim rangeA As Excel.Range = targetSheet.Range("A" & rowNumber.ToString)
                     Dim rangeC As Excel.Range = targetSheet.Range("C" & rowNumber.ToString)
                     'タイトル行（ヘッダー）
                     If rowNumber = 1 Then
-                        result.AddResult(CType(rangeA.WrapText, Boolean))
+                        result.AddResult(CType(rangeB.WrapText, Boolean))
                         ' InStr returns 0 when vbLf is absent. It also returns 0 for an empty
                         ' cell, whose value converts to Nothing.
-                        result.AddResult(InStr(CType(rangeA.Value, String), vbLf) <= 0)
+                        result.AddResult(InStr(CType(rangeB.Value, String), vbLf) <= 0)
                     Else
-                        result.AddResult(Not CType(rangeA.WrapText, Boolean))
+                        result.AddResult(Not CType(rangeB.WrapText, Boolean))
                     End If
-                    result.AddResult(Not CType(rangeB.WrapText, Boolean))
+                    result.AddResult(Not CType(rangeA.WrapText, Boolean))
                     result.AddResult(Not CType(rangeC.WrapText, Boolean))
 
                 Next

@@ -16,7 +16,7 @@ Public Class Q1_18
     ''' </summary>
     Protected Overrides Function Mark() As Boolean
         Dim objResult As New clsResult
-        Dim fileName = ""
+        Dim xmlFolder = ""
         Try
             logger.Info("QE01")
             '「1」参照
@@ -127,15 +127,14 @@ Public Class Q1_18
             '名前空間を登録
             clsXml.AddNamespace(xmlNsMgr)
             '保存のため一旦閉じる
-            fileName = WriteExcelXML(_Excel.App)
+            xmlFolder = WriteExcelXML(_Excel.App)
             ' Returning here adds no results, but the Finally block still runs DeleteExcelXML.
-            If fileName.Length <= 0 Then
+            If xmlFolder.Length <= 0 Then
                 Return False
             End If
 
-            ' fileName is used as a folder, and chart1.xml is read from the xl\charts folder
-            ' beneath it.
-            Dim document = My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(fileName, "xl", "charts", "chart1.xml"))
+            ' chart1.xml is read from the xl\charts folder beneath xmlFolder.
+            Dim document = My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlFolder, "xl", "charts", "chart1.xml"))
             xmlDoc.LoadXml(document)
             ' Only the first matching series' category cache is checked.
             Dim xmlNodes As System.Xml.XmlNodeList = xmlDoc.SelectNodes("//c:plotArea/c:pieChart/c:ser/c:cat/c:strRef/c:strCache", xmlNsMgr)
@@ -161,7 +160,7 @@ Public Class Q1_18
             logger.Warn("QE03")
         Finally
             ' Runs on every exit path, including the early return above.
-            DeleteExcelXML(fileName)
+            DeleteExcelXML(xmlFolder)
         End Try
 
         logger.Info("QE02")
