@@ -17,7 +17,6 @@ Public Class Q2_18
             logger.Info("QE01")
             Dim SheetNumber As Integer = findSheetNumber("売上推移")    '指定するシート名
             If SheetNumber > 0 Then
-                Dim xlObjBook As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 xlObjSheet = _Excel.App.ActiveWorkbook.Sheets(SheetNumber)
                 Dim shapCount As Integer = 0
                 If xlObjSheet.Shapes.Count > 0 Then

@@ -14,7 +14,6 @@ Public Class Q2_22
             logger.Info("QE01")
             Dim SheetNumber As Integer = findSheetNumber("実務系")    '指定するシート名
             If SheetNumber > 0 Then
-                Dim xlObjBook As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 xlObjSheet = _Excel.App.ActiveWorkbook.Sheets(SheetNumber)
                 ' The first shape is taken as the chart; if it is not a chart object the cast
                 ' throws and the Catch records False.

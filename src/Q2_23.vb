@@ -14,7 +14,6 @@ Public Class Q2_23
             logger.Info("QE01")
             Dim SheetNumber As Integer = findSheetNumber("年間申込者数")    '指定するシート名
             If SheetNumber > 0 Then
-                Dim xlObjBook As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 xlObjSheet = _Excel.App.ActiveWorkbook.Sheets(SheetNumber)
                 If xlObjSheet.ListObjects.Count > 0 Then    'テーブルが存在する場合
                     xlObjListObject = xlObjSheet.ListObjects(1)

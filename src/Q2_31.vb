@@ -17,7 +17,6 @@ Public Class Q2_31
             Dim sn As Integer = findSheetNumber("売上明細")
             If sn > 0 Then
 
-                Dim wbk As Workbook = _Excel.App.ActiveWorkbook
                 Dim sheet As _Worksheet
                 sheet = _Excel.App.ActiveWorkbook.Sheets.Item(sn)
 
