@@ -32,7 +32,7 @@ Public Class Q2_08
 
                     Dim oSparkLineGroups As Excel.SparklineGroup
 
-                    oSparkLineGroups = DirectCast(oSheet.Range("A1:R28").SparklineGroups(1), Microsoft.Office.Interop.Excel.SparklineGroup)
+                    oSparkLineGroups = oSheet.Range("A1:R28").SparklineGroups(1)
 
                     If Not IsNothing(oSparkLineGroups) Then
                         ' Location is compared in absolute form, but SourceData is compared in
