@@ -37,9 +37,9 @@ Public Class Q2_02
                     ' check.
                     For i As Integer = 4 To 39
                         result.AddResult(CInt(oSheet.Range("D" & i).IndentLevel) = 1)
-                        ' Alignment is compared as a raw integer value, so these literals must
+                        ' Alignment is compared as a raw integer value, so these constants must
                         ' match the values Excel returns.
-                        result.AddResult(CInt(oSheet.Range("D" & i).HorizontalAlignment) = -4152)
+                        result.AddResult(CInt(oSheet.Range("D" & i).HorizontalAlignment) = Excel.XlHAlign.xlHAlignRight)
                     Next
 
                     ' When a whole range is read at once, the cells must all share one value. If
@@ -47,8 +47,8 @@ Public Class Q2_02
                     ' catch marks the check wrong.
                     result.AddResult(CInt(oSheet.Range("C4:C39").IndentLevel) = 0)
                     result.AddResult(CInt(oSheet.Range("E4:E39").IndentLevel) = 0)
-                    result.AddResult(CInt(oSheet.Range("C4:C39").HorizontalAlignment) = 1)
-                    result.AddResult(CInt(oSheet.Range("E4:E39").HorizontalAlignment) = -4108)
+                    result.AddResult(CInt(oSheet.Range("C4:C39").HorizontalAlignment) = Excel.XlHAlign.xlHAlignGeneral)
+                    result.AddResult(CInt(oSheet.Range("E4:E39").HorizontalAlignment) = Excel.XlHAlign.xlHAlignCenter)
 
                     Dim oDoubleBorders As Excel.Borders
                     Dim oEdge As Excel.XlBordersIndex()

@@ -31,7 +31,7 @@ Public Class Q2_18
                 If xlObjSheet.Shapes.Count > 0 And shapCount = 1 Then
                     If xlObjSheet.Shapes.Item(1).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                         ' Visible is compared with -1, the msoTrue value.
-                        objResult.AddResult(xlObjSheet.Shapes.Item(1).Visible = -1)  '指定状況はTrue
+                        objResult.AddResult(xlObjSheet.Shapes.Item(1).Visible = Microsoft.Office.Core.MsoTriState.msoTrue)  '指定状況はTrue
                         xlObjChart = CType(xlObjSheet.Shapes.Item(1).OLEFormat.Object, Microsoft.Office.Interop.Excel.ChartObject).Chart
                         xlObjSeries = xlObjChart.SeriesCollection(1)
                         ' A series with no trendline makes Trendlines(1) throw, and the Catch
