@@ -30,28 +30,28 @@ Public Class Q2_08
                 With _Excel.App.ActiveWorkbook
                     oSheet = .Sheets(mark_sheetNo)
 
-                    Dim oSparkLineGroups As Excel.SparklineGroup
+                    Dim oSparklineGroup As Excel.SparklineGroup
 
-                    oSparkLineGroups = oSheet.Range("A1:R28").SparklineGroups(1)
+                    oSparklineGroup = oSheet.Range("A1:R28").SparklineGroups(1)
 
-                    If Not IsNothing(oSparkLineGroups) Then
+                    If Not IsNothing(oSparklineGroup) Then
                         ' Location is compared in absolute form, but SourceData is compared in
                         ' relative form.
-                        result.AddResult(oSparkLineGroups.Location.Address = "$J$4:$J$12")
+                        result.AddResult(oSparklineGroup.Location.Address = "$J$4:$J$12")
 
-                        result.AddResult(oSparkLineGroups.SourceData = "D4:G12")
+                        result.AddResult(oSparklineGroup.SourceData = "D4:G12")
 
-                        result.AddResult(oSparkLineGroups.Type = Excel.XlSparkType.xlSparkLine)
+                        result.AddResult(oSparklineGroup.Type = Excel.XlSparkType.xlSparkLine)
 
-                        result.AddResult(oSparkLineGroups.Axes.Vertical.MinScaleType = Excel.XlSparkScale.xlSparkScaleCustom)
+                        result.AddResult(oSparklineGroup.Axes.Vertical.MinScaleType = Excel.XlSparkScale.xlSparkScaleCustom)
 
                         ' CInt rounds, so any custom minimum from -0.5 to 0.5 counts as 0. For
                         ' example, 0.4 passes and 0.6 fails.
-                        result.AddResult(CInt(oSparkLineGroups.Axes.Vertical.CustomMinScaleValue) = 0)
+                        result.AddResult(CInt(oSparklineGroup.Axes.Vertical.CustomMinScaleValue) = 0)
 
                         ' The maximum must be shared across the group. A custom maximum or an
                         ' automatic maximum for each sparkline fails.
-                        result.AddResult(oSparkLineGroups.Axes.Vertical.MaxScaleType = Excel.XlSparkScale.xlSparkScaleGroup)
+                        result.AddResult(oSparklineGroup.Axes.Vertical.MaxScaleType = Excel.XlSparkScale.xlSparkScaleGroup)
 
                     End If
 

@@ -18,17 +18,17 @@ Public Class Q2_18
             Dim SheetNumber As Integer = findSheetNumber("売上推移")    '指定するシート名
             If SheetNumber > 0 Then
                 xlObjSheet = _Excel.App.ActiveWorkbook.Sheets(SheetNumber)
-                Dim shapCount As Integer = 0
+                Dim chartCount As Integer = 0
                 If xlObjSheet.Shapes.Count > 0 Then
                     For loop1 As Integer = 1 To xlObjSheet.Shapes.Count
                         If xlObjSheet.Shapes.Item(loop1).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
-                            shapCount = shapCount + 1
+                            chartCount = chartCount + 1
                         End If
                     Next
                 End If
                 ' Shapes.Item(1) is read next, so a lone chart that is not the first shape takes
                 ' the False branch.
-                If xlObjSheet.Shapes.Count > 0 And shapCount = 1 Then
+                If xlObjSheet.Shapes.Count > 0 And chartCount = 1 Then
                     If xlObjSheet.Shapes.Item(1).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                         ' Visible is compared with -1, the msoTrue value.
                         objResult.AddResult(xlObjSheet.Shapes.Item(1).Visible = Microsoft.Office.Core.MsoTriState.msoTrue)  '指定状況はTrue

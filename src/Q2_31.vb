@@ -24,11 +24,11 @@ Public Class Q2_31
                 ' or F-column reference, with the comparison written either way round.
                 For i As Integer = 4 To 258
 
-                    Dim violation As Range = sheet.Range("H" & i)
-                    retv.AddResult(clsExcelQuest.CompFormula(violation.Formula, "=IF([@数量]>100,""在庫確認"","""")") OrElse clsExcelQuest.CompFormula(violation.Formula, "=IF(100<[@数量],""在庫確認"","""")") OrElse clsExcelQuest.CompFormula(violation.Formula, "=IF(F" & i & ">100,""在庫確認"","""")") OrElse clsExcelQuest.CompFormula(violation.Formula, "=IF(100<F" & i & ",""在庫確認"","""")"))
+                    Dim cellH As Range = sheet.Range("H" & i)
+                    retv.AddResult(clsExcelQuest.CompFormula(cellH.Formula, "=IF([@数量]>100,""在庫確認"","""")") OrElse clsExcelQuest.CompFormula(cellH.Formula, "=IF(100<[@数量],""在庫確認"","""")") OrElse clsExcelQuest.CompFormula(cellH.Formula, "=IF(F" & i & ">100,""在庫確認"","""")") OrElse clsExcelQuest.CompFormula(cellH.Formula, "=IF(100<F" & i & ",""在庫確認"","""")"))
 
                     ' The displayed result must be either the flag word or empty.
-                    retv.AddResult(violation.Text = "在庫確認" OrElse violation.Text = "")
+                    retv.AddResult(cellH.Text = "在庫確認" OrElse cellH.Text = "")
                     retv.AddResult(sheet.Range("I" & i).Formula = "")
                     ' H259, just below the last checked row, must hold no formula.
                     retv.AddResult(sheet.Range("H259").Formula = "")
