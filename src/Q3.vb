@@ -81,7 +81,6 @@ Public Class Q3_32
 
             Dim sheetNum = findSheetNumber("0701")  'シートインデックス取得
             If sheetNum > 0 Then
-                Dim sheet As Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNum)
                 Dim ps As Excel.PageSetup = CType(_Excel.App.ActiveWorkbook.Sheets(sheetNum), Excel._Worksheet).PageSetup    'ページ設定
                 ' In Excel footers, &P is the page number and &A the sheet name. Under Option
                 ' Compare Text the match ignores case.
@@ -122,8 +121,6 @@ Public Class Q3_33
 
             Dim sheetNum = findSheetNumber("時間帯別") 'シートインデックス取得
             If sheetNum > 0 Then
-                Dim book As Excel.Workbook = _Excel.App.ActiveWorkbook  'ブック
-
                 Dim sheet As Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNum)
 
                 ' Only shapes of type chart are counted, so pictures or text boxes on the

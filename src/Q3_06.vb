@@ -26,8 +26,6 @@ Public Class Q3_06
             Dim sheetNumber = findSheetNumber("営業所")
             If (sheetNumber > 0) Then
                 Dim workSheet As Excel.Worksheet
-                Dim curBook As Excel.Workbook
-                curBook = _Excel.App.ActiveWorkbook
                 workSheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber)
                 ' The sheet must hold exactly one table. A second table fails the task.
                 If workSheet.ListObjects.Count = 1 Then

@@ -24,7 +24,6 @@ Public Class Q3_09
             Dim sheetNumber As Integer = Me.findSheetNumber("商品")
 
             If sheetNumber > 0 Then
-                Dim wb As Workbook = _Excel.App.ActiveWorkbook
                 With DirectCast(_Excel.App.ActiveWorkbook.Sheets(sheetNumber), Excel._Worksheet)
 
                     Dim c As Microsoft.Office.Interop.Excel.Range

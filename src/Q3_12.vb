@@ -28,7 +28,6 @@ Public Class Q3_12
             Dim sheetNumber As Integer = Me.findSheetNumber("会員")
 
             If sheetNumber > 0 Then
-                Dim wb As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 With DirectCast(_Excel.App.ActiveWorkbook.Sheets(sheetNumber), Excel._Worksheet)
                     ' colno 0 to 5 maps to columns B to G. For example, colno 2 and rowno 5 give
                     ' D5.

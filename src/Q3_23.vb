@@ -75,8 +75,6 @@ Public Class Q3_23
             If sheetNumber > 0 Then
                 _Excel.App.ScreenUpdating = False
 
-                Dim targetSheet As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber)
-
                 preSheetNumber = wb.ActiveSheet.Index
 
                 ' The sheet is matched by name and selected because View belongs to the active

@@ -14,7 +14,6 @@ Public Class Q3_27
             Dim diagramSheetNumber As Integer = findSheetNumber("4Q")
             If diagramSheetNumber > 0 Then
 
-                Dim wb As Workbook = _Excel.App.ActiveWorkbook
                 Dim ws As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(diagramSheetNumber)
                 Dim cnt As Integer = 0
 

@@ -16,7 +16,6 @@ Public Class Q3_28
             logger.Info("QE01")
             Dim tableSheetNumber As Integer = findSheetNumber("商品リスト")
             If tableSheetNumber > 0 Then
-                Dim newWb As Workbook = _Excel.App.ActiveWorkbook
                 Dim ws As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(tableSheetNumber)
                 ' A sheet without a table fails.
                 If ws.ListObjects.Count > 0 Then

@@ -176,7 +176,6 @@ Public Class Q3_18
             logger.Info("QE01")
             Dim number1 As Integer = findSheetNumber("試験分析")
             If number1 > 0 Then
-                Dim book As Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim sheet As Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets.Item(number1)
 
                 Dim cntChart As Integer = 0
