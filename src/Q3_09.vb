@@ -44,7 +44,7 @@ Public Class Q3_09
                         result.AddResult(CStr(.Range("G3").Value).Equals("備考"))
                         ' This = follows Option Compare Text, so the style name matches regardless
                         ' of case. The Equals on G3 above compares exactly.
-                        result.AddResult(CStr(tableStyleName1) = "TableStyleLight1")
+                        result.AddResult(tableStyleName1 = "TableStyleLight1")
                     Else
                         result.AddResult(False)
                     End If
