@@ -275,7 +275,7 @@ Public Class Q3_35
                 ' -4142 is Excel's "no colour" index, so the header row must have no fill.
                 ' Each property is read for the whole range C3:O3 at once, so every cell must
                 ' share it. Excel reports a mixed range as null, not as a common value.
-                result.AddResult(sheet.Range("C3:O3").Interior.ColorIndex = -4142) '項目の色
+                result.AddResult(sheet.Range("C3:O3").Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone) '項目の色
                 result.AddResult(sheet.Range("C3:O3").Font.Name = "游ゴシック") 'フォント名
                 ' FontStyle returns the localized style name, so the Japanese name for bold is
                 ' expected.

@@ -183,14 +183,14 @@ Public Class Q3_18
                     For i As Integer = 1 To sheet.Shapes.Count
                         ' Shape type 3 is a chart. The sheet must hold exactly one, so an extra or
                         ' deleted chart fails even if another chart is correct.
-                        If sheet.Shapes.Item(i).Type = 3 Then
+                        If sheet.Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                             cntChart += 1
                         End If
                     Next
                 End If
                 If sheet.Shapes.Count > 0 And cntChart = 1 Then
                     For i As Integer = 1 To sheet.Shapes.Count
-                        If sheet.Shapes.Item(i).Type = 3 Then
+                        If sheet.Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                             ret.AddResult(sheet.Shapes.Item(i).Visible = True)
 
                             Dim targetChart As Excel.Chart = CType(sheet.Shapes.Item(i).OLEFormat.Object, Excel.ChartObject).Chart
@@ -317,13 +317,13 @@ Public Class Q3_20
                         ret.AddResult(sheet.Range("D27:F27").Interior.Color = 14408667)
                         If irows = 27 Then
                             If idx = Excel.XlBordersIndex.xlEdgeBottom Then
-                                ret.AddResult(borders(idx).LineStyle = 1)
+                                ret.AddResult(borders(idx).LineStyle = XlLineStyle.xlContinuous)
                             Else
                                 ret.AddResult(borders(idx).LineStyle = Excel.Constants.xlNone)
                             End If
                         ElseIf irows = 28 Then
                             If idx = Excel.XlBordersIndex.xlEdgeTop Then
-                                ret.AddResult(borders(idx).LineStyle = 1)
+                                ret.AddResult(borders(idx).LineStyle = XlLineStyle.xlContinuous)
                             ElseIf idx = Excel.XlBordersIndex.xlEdgeBottom Then
                                 ret.AddResult(borders(idx).LineStyle = XlLineStyle.xlDouble)
                             Else
