@@ -37,17 +37,17 @@ Public Class Q3_31
                     ' rows 4 to 13. On the last row the next row is outside the table, so its
                     ' E cell normally matches neither branch and no pair is checked.
                     For count = 4 To List.ListRows.Count + 3 '値の並び順
-                        Dim f As Excel.Range = sheet.Range("E" & count)
-                        Dim ff As Excel.Range = sheet.Range("F" & count)
+                        Dim cellE As Excel.Range = sheet.Range("E" & count)
+                        Dim cellF As Excel.Range = sheet.Range("F" & count)
 
                         ' Within one E group (F or M), column F must not decrease from a row
                         ' to the next. Pairs that span two groups are not compared. Option
                         ' Compare Text makes "f" and "m" match as well. Val turns non-numeric
                         ' text into 0.
-                        If f.Text = "F" AndAlso sheet.Range("E" & count + 1).Text = "F" Then
-                            result.AddResult(Val(ff.Value) <= Val(sheet.Range("F" & count + 1).Value))
-                        ElseIf f.Text = "M" AndAlso sheet.Range("E" & count + 1).Text = "M" Then
-                            result.AddResult(Val(ff.Value) <= Val(sheet.Range("F" & count + 1).Value))
+                        If cellE.Text = "F" AndAlso sheet.Range("E" & count + 1).Text = "F" Then
+                            result.AddResult(Val(cellF.Value) <= Val(sheet.Range("F" & count + 1).Value))
+                        ElseIf cellE.Text = "M" AndAlso sheet.Range("E" & count + 1).Text = "M" Then
+                            result.AddResult(Val(cellF.Value) <= Val(sheet.Range("F" & count + 1).Value))
                         End If
                     Next count
                 Else
@@ -125,16 +125,16 @@ Public Class Q3_33
 
                 ' Only shapes of type chart are counted, so pictures or text boxes on the
                 ' sheet do not change the count.
-                Dim shapeCount As Integer = 0
+                Dim chartCount As Integer = 0
                 If sheet.Shapes.Count > 0 Then
                     '図の数チェック #60601
                     For cnt As Integer = 1 To sheet.Shapes.Count
-                        If sheet.Shapes.Item(cnt).Type = MsoShapeType.msoChart Then shapeCount += 1
+                        If sheet.Shapes.Item(cnt).Type = MsoShapeType.msoChart Then chartCount += 1
                     Next
                 End If
 
                 ' The sheet must hold exactly two charts. Only shape 1 is then inspected.
-                If sheet.Shapes.Count > 0 And shapeCount = 2 Then
+                If sheet.Shapes.Count > 0 And chartCount = 2 Then
                     If sheet.Shapes.Item(1).Type = MsoShapeType.msoChart Then
                         result.AddResult(sheet.Shapes.Item(1).Visible = True)   '可視チェック #58484
 

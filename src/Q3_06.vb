@@ -33,16 +33,16 @@ Public Class Q3_06
                     result.AddResult(Not CBool(workSheet.Range("B3").Font.Bold))
 
                     If workSheet.ListObjects.Count = 1 Then
-                        Dim rangeA3F3 As Excel.ListObject
-                        rangeA3F3 = workSheet.ListObjects.Item(1)
+                        Dim table As Excel.ListObject
+                        table = workSheet.ListObjects.Item(1)
                         ' The header row must start at B3 and B10:F10 must lie outside the table.
                         ' A table extended by a row or started a row off fails.
-                        result.AddResult(rangeA3F3.HeaderRowRange.Address = "$B$3:$F$3")
+                        result.AddResult(table.HeaderRowRange.Address = "$B$3:$F$3")
                         result.AddResult(workSheet.Range("B3").Value = "営業所")
                         result.AddResult(IsNothing(workSheet.Range("B10:F10").ListObject))
-                        result.AddResult(rangeA3F3.ShowTableStyleRowStripes)
-                        result.AddResult(rangeA3F3.TableStyle.Name = "TableStyleMedium2")
-                        result.AddResult(rangeA3F3.ShowHeaders)
+                        result.AddResult(table.ShowTableStyleRowStripes)
+                        result.AddResult(table.TableStyle.Name = "TableStyleMedium2")
+                        result.AddResult(table.ShowHeaders)
                     Else
                         result.AddResult(False)
                     End If

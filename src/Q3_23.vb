@@ -40,10 +40,10 @@ Public Class Q3_23
             ' block still runs DeleteExcelXML.
             If xmlPath.Length > 0 Then
                 xmlDoc.LoadXml(My.Computer.FileSystem.ReadAllText(System.IO.Path.Combine(xmlPath, "xl", GetSheetXmlPath(xmlPath, "申込確認書"))))
-                Dim newNode = xmlDoc.DocumentElement.GetElementsByTagName("pageSetup")
+                Dim pageSetupNodes = xmlDoc.DocumentElement.GetElementsByTagName("pageSetup")
                 ' The first pageSetup element must carry scale="95". If pageSetup or its scale
                 ' attribute is absent, the read throws and the Catch adds False.
-                If newNode.Item(0).Attributes("scale").Value = "95" Then
+                If pageSetupNodes.Item(0).Attributes("scale").Value = "95" Then
                     isXmlValid = True
                 Else
                     isXmlValid = False

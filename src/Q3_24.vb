@@ -27,10 +27,10 @@ Public Class Q3_24
             Dim freeSheetNumber As Integer = findSheetNumber("開講コース")
             If freeSheetNumber > 0 Then
 
-                Dim newWb1 As Workbook = _Excel.App.ActiveWorkbook
+                Dim wb As Workbook = _Excel.App.ActiveWorkbook
                 Dim ws As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(freeSheetNumber)
 
-                Dim wnd As Window = newWb1.Windows(1)
+                Dim wnd As Window = wb.Windows(1)
 
                 ws.Activate()
 

@@ -46,13 +46,13 @@ Public Class Q3_30
         logger.Info("QE01")
 
         Try
-            Dim sheet1 As Integer = findSheetNumber("0701")
-            Dim sheet2 As Integer = findSheetNumber("0702")
+            Dim sheetNumber1 As Integer = findSheetNumber("0701")
+            Dim sheetNumber2 As Integer = findSheetNumber("0702")
             ' Both sheets 0701 and 0702 must exist, or the question fails.
-            If sheet1 > 0 And sheet2 > 0 Then
+            If sheetNumber1 > 0 And sheetNumber2 > 0 Then
 
-                Dim ws1 As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheet1)
-                Dim ws2 As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheet2)
+                Dim ws1 As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber1)
+                Dim ws2 As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber2)
 
                 Dim cl As Range = ws2.Range("B1")
 

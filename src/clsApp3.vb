@@ -29,7 +29,7 @@ Public Class Q3_17
                 Dim xml As New System.Xml.XmlDocument
                 Dim nt As Xml.XmlNameTable = xml.NameTable
                 Dim nsMgr As New Xml.XmlNamespaceManager(nt)
-                Dim F1 As Boolean = False
+                Dim ruleFound As Boolean = False
                 clsXml.AddNamespace(nsMgr)
                 nsMgr.AddNamespace("xl", "http://schemas.openxmlformats.org/spreadsheetml/2006/main")
                 dir = clsExcelQuest.WriteExcelXML(_Excel.App)
@@ -47,12 +47,12 @@ Public Class Q3_17
                         ' Option Compare Text makes this comparison case-insensitive. One rule
                         ' must cover exactly D5:G44, so separate rules per column do not match.
                         If conditionalFormattings.Item(i).Attributes("sqref").Value = "D5:G44" Then
-                            F1 = True
+                            ruleFound = True
                             Exit For
                         End If
                     Next
                 End If
-                ret.AddResult(F1 Or rangeCnt = 1)
+                ret.AddResult(ruleFound Or rangeCnt = 1)
             Else
                 ret.AddResult(False)
             End If
