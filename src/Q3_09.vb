@@ -24,7 +24,6 @@ Public Class Q3_09
             Dim sheetNumber As Integer = Me.findSheetNumber("商品")
 
             If sheetNumber > 0 Then
-                Dim wb As Workbook = _Excel.App.ActiveWorkbook
                 With DirectCast(_Excel.App.ActiveWorkbook.Sheets(sheetNumber), Excel._Worksheet)
 
                     Dim c As Microsoft.Office.Interop.Excel.Range
@@ -45,7 +44,7 @@ Public Class Q3_09
                         result.AddResult(CStr(.Range("G3").Value).Equals("備考"))
                         ' This = follows Option Compare Text, so the style name matches regardless
                         ' of case. The Equals on G3 above compares exactly.
-                        result.AddResult(CStr(tableStyleName1) = "TableStyleLight1")
+                        result.AddResult(tableStyleName1 = "TableStyleLight1")
                     Else
                         result.AddResult(False)
                     End If

@@ -29,7 +29,7 @@ Public Class Q3_17
                 Dim xml As New System.Xml.XmlDocument
                 Dim nt As Xml.XmlNameTable = xml.NameTable
                 Dim nsMgr As New Xml.XmlNamespaceManager(nt)
-                Dim F1 As Boolean = False
+                Dim ruleFound As Boolean = False
                 clsXml.AddNamespace(nsMgr)
                 nsMgr.AddNamespace("xl", "http://schemas.openxmlformats.org/spreadsheetml/2006/main")
                 dir = clsExcelQuest.WriteExcelXML(_Excel.App)
@@ -47,12 +47,12 @@ Public Class Q3_17
                         ' Option Compare Text makes this comparison case-insensitive. One rule
                         ' must cover exactly D5:G44, so separate rules per column do not match.
                         If conditionalFormattings.Item(i).Attributes("sqref").Value = "D5:G44" Then
-                            F1 = True
+                            ruleFound = True
                             Exit For
                         End If
                     Next
                 End If
-                ret.AddResult(F1 Or rangeCnt = 1)
+                ret.AddResult(ruleFound Or rangeCnt = 1)
             Else
                 ret.AddResult(False)
             End If
@@ -176,7 +176,6 @@ Public Class Q3_18
             logger.Info("QE01")
             Dim number1 As Integer = findSheetNumber("試験分析")
             If number1 > 0 Then
-                Dim book As Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim sheet As Excel.Worksheet = _Excel.App.ActiveWorkbook.Sheets.Item(number1)
 
                 Dim cntChart As Integer = 0
@@ -184,14 +183,14 @@ Public Class Q3_18
                     For i As Integer = 1 To sheet.Shapes.Count
                         ' Shape type 3 is a chart. The sheet must hold exactly one, so an extra or
                         ' deleted chart fails even if another chart is correct.
-                        If sheet.Shapes.Item(i).Type = 3 Then
+                        If sheet.Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                             cntChart += 1
                         End If
                     Next
                 End If
                 If sheet.Shapes.Count > 0 And cntChart = 1 Then
                     For i As Integer = 1 To sheet.Shapes.Count
-                        If sheet.Shapes.Item(i).Type = 3 Then
+                        If sheet.Shapes.Item(i).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                             ret.AddResult(sheet.Shapes.Item(i).Visible = True)
 
                             Dim targetChart As Excel.Chart = CType(sheet.Shapes.Item(i).OLEFormat.Object, Excel.ChartObject).Chart
@@ -318,13 +317,13 @@ Public Class Q3_20
                         ret.AddResult(sheet.Range("D27:F27").Interior.Color = 14408667)
                         If irows = 27 Then
                             If idx = Excel.XlBordersIndex.xlEdgeBottom Then
-                                ret.AddResult(borders(idx).LineStyle = 1)
+                                ret.AddResult(borders(idx).LineStyle = XlLineStyle.xlContinuous)
                             Else
                                 ret.AddResult(borders(idx).LineStyle = Excel.Constants.xlNone)
                             End If
                         ElseIf irows = 28 Then
                             If idx = Excel.XlBordersIndex.xlEdgeTop Then
-                                ret.AddResult(borders(idx).LineStyle = 1)
+                                ret.AddResult(borders(idx).LineStyle = XlLineStyle.xlContinuous)
                             ElseIf idx = Excel.XlBordersIndex.xlEdgeBottom Then
                                 ret.AddResult(borders(idx).LineStyle = XlLineStyle.xlDouble)
                             Else
