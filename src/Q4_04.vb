@@ -1,7 +1,6 @@
 Option Compare Text
 
 Imports Microsoft.Office.Interop.Excel
-Imports MOS365.Excel
 Imports Scripting
 
 Public Class Q4_04

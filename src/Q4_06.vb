@@ -1,7 +1,6 @@
 Option Compare Text
 
 Imports Microsoft.Office.Interop.Excel
-Imports MOS365.Excel
 Imports VBIDE = Microsoft.Vbe.Interop
 
 Public Class Q4_06

@@ -2,7 +2,6 @@ Option Compare Text
 
 Imports System.Runtime.InteropServices
 Imports Microsoft.Office.Interop.Excel
-Imports MOS365.Excel
 Imports VBIDE = Microsoft.Vbe.Interop
 
 Public Class Q4_07
