@@ -24,10 +24,7 @@ Public Class Q4_03
             ' ----------------------
             If iSheetNum > 0 Then
 
-                Dim objWorkbook As Workbook = _Excel.App.ActiveWorkbook
                 Dim objWorksheet As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(iSheetNum)
-
-                Dim objNames As Names = objWorkbook.Names
 
                 ' Formula returns the literal text of a constant cell, so each header must be
                 ' typed exactly as given, not produced by a formula.

@@ -25,7 +25,6 @@ Public Class Q4_04
             If iSheetNum > 0 Then
 
                 Dim objWorkbook As Workbook = _Excel.App.ActiveWorkbook
-                Dim objWorksheet As _Worksheet = objWorkbook.Sheets(iSheetNum)
                 Dim objProductWorksheet As _Worksheet = objWorkbook.Sheets(iProductSheetNum)
 
                 ' Each of these three built-in properties must read as an empty string for the

@@ -20,7 +20,6 @@ Public Class Q4_05
             ' ----------------------
             If iSheetNum > 0 Then
 
-                Dim objWorkbook As Workbook = _Excel.App.ActiveWorkbook
                 Dim objWorksheet As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(iSheetNum)
                 Dim strArrColumn() As String = {"B", "C", "D", "E", "F", "G", "H"}
                 ' The first shape on the sheet is assumed to be a chart object; if it is not,

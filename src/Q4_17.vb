@@ -17,8 +17,6 @@ Public Class Q4_17
             logger.Info("QE01")
             Dim sheetNumber As Integer = findSheetNumber("改善ポイント")
             If (sheetNumber > 0) Then
-                Dim wBook As Excel.Workbook
-                wBook = _Excel.App.ActiveWorkbook
                 Dim wSheet As Excel.Worksheet
                 wSheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber)
 

@@ -25,8 +25,6 @@ Public Class Q4_20
                     str = (wSheet.Range("D7").Comment.Text())
                 End If
 
-                Dim target As String = Right(str, 16)
-
                 ' The wildcards on both sides allow any text before or after the sentence.
                 result.AddResult(str Like "*食物繊維を積極的に取りましょう。*")
             Else

@@ -16,8 +16,6 @@ Public Class Q4_22
             logger.Info("QE01")
             Dim sheetNumber As Integer = findSheetNumber("商品別集計")
             If (sheetNumber > 0) Then
-                Dim wBook As Excel.Workbook
-                wBook = _Excel.App.ActiveWorkbook
                 Dim wSheet As Excel.Worksheet
                 wSheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber)
 

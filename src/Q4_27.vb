@@ -15,7 +15,6 @@ Public Class Q4_27
             Dim sheetIndex = findSheetNumber("チケット売上")
 
             If sheetIndex > 0 Then
-                Dim wb = _Excel.App.ActiveWorkbook
                 Dim ws = CType(_Excel.App.ActiveWorkbook.Sheets(sheetIndex), Microsoft.Office.Interop.Excel._Worksheet)
 
                 If ws.ListObjects.Count > 0 Then

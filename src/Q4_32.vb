@@ -29,8 +29,6 @@ Public Class Q4_32
 
 
             If (tmpSheetNo > 0) Then
-                Dim tmpSheet As _Worksheet = tmpBook.Sheets(tmpSheetNo)
-
                 Dim xmlDocument As New XmlDocument
                 Dim xmlNameTable As XmlNameTable = xmlDocument.NameTable
                 'Set up nameSpaceManager

@@ -22,9 +22,6 @@ Public Class Q4_33
                 Dim tmpBook As Workbook = _Excel.App.ActiveWorkbook
 
                 Dim tmpSheet As _Worksheet = tmpBook.Sheets(tmpSheetNo)
-                Dim flgChartType As Boolean
-                Dim flgSeriesCollection As Boolean
-                Dim flgLocation As Boolean
 
                 Dim tmpCntChart As Integer = 0
 
@@ -58,13 +55,10 @@ Public Class Q4_33
                             Dim tmpSeries As Series = cht.SeriesCollection(1)
 
                             'フォーミュラの内容を確認
-                            Dim toukeiFormula As String = tmpSeries.Formula
 
                             ' The series name may be empty or B16. The plot order must be 1.
                             res.AddResult(CompFormula(tmpSeries.Formula, "=SERIES(,集計!$C$3:$H$3,集計!$C$16:$H$16,1)") OrElse
                                               CompFormula(tmpSeries.Formula, "=SERIES(集計!$B$16,集計!$C$3:$H$3,集計!$C$16:$H$16,1)"))
-
-                            Dim tmpLeft As Double
 
                             With tmpSheet.Shapes.Item(ChartNo)
                                 ' Compares points. The chart's left edge must not be left of I3's
