@@ -78,9 +78,9 @@ Public Class Q4_01
 
                     ' Each chart on the sheet must carry style 342. Other shape types are
                     ' skipped.
-                    For contral = 1 To sheet.Shapes.Count
-                        If sheet.Shapes.Item(contral).Type = MsoShapeType.msoChart Then '該当図の種類を判定
-                            Dim oleObj As Excel.ChartObject = sheet.Shapes.Item(contral).OLEFormat.Object
+                    For shapeIndex = 1 To sheet.Shapes.Count
+                        If sheet.Shapes.Item(shapeIndex).Type = MsoShapeType.msoChart Then '該当図の種類を判定
+                            Dim oleObj As Excel.ChartObject = sheet.Shapes.Item(shapeIndex).OLEFormat.Object
 
                             Dim chart As Excel.Chart = oleObj.Chart
 
@@ -88,7 +88,7 @@ Public Class Q4_01
 
                         End If
 
-                    Next contral
+                    Next shapeIndex
                 Else
                     result.AddResult(False)
                 End If

@@ -31,13 +31,13 @@ Public Class Q4_17
 
 
                     '縦軸の軸ラベルの文字列を縦書きで表示をすることを確認
-                    Dim AxisX As Excel.Axis = vChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
+                    Dim valueAxis As Excel.Axis = vChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
                     ' The orientation must equal -4128 exactly, and any other setting fails.
-                    result.AddResult(CInt(AxisX.AxisTitle.Orientation) = -4128)
+                    result.AddResult(CInt(valueAxis.AxisTitle.Orientation) = -4128)
 
                     '縦軸の軸ラベルが「mg」であることを確認
-                    If Not IsNothing(AxisX) Then
-                        Dim axisTitle As String = AxisX.AxisTitle.Text
+                    If Not IsNothing(valueAxis) Then
+                        Dim axisTitle As String = valueAxis.AxisTitle.Text
                         ' String.Equals is ordinal and ignores Option Compare Text, so "mg" must
                         ' match case exactly, unlike the title check.
                         result.AddResult(axisTitle.Equals("mg"))

@@ -12,7 +12,7 @@ Public Class Q4_30
             logger.Info("QE01")
             ' The sheet that was active is saved here so it can be made active again after the
             ' check.
-            Dim ActiveWorksheetIndex = CType(_Excel.App.ActiveSheet, Microsoft.Office.Interop.Excel._Worksheet)
+            Dim savedActiveSheet = CType(_Excel.App.ActiveSheet, Microsoft.Office.Interop.Excel._Worksheet)
             Dim sheetIndex = findSheetNumber("チケット売上")
 
             If sheetIndex > 0 Then
@@ -32,7 +32,7 @@ Public Class Q4_30
                     ' The window must be split below row 4, with no split between columns and no
                     ' frozen panes.
                     result.AddResult(.SplitRow = 4)
-                    ActiveWorksheetIndex.Activate()
+                    savedActiveSheet.Activate()
                 End With
             Else
                 result.AddResult(False)

@@ -34,7 +34,7 @@ Public Class Q4_32
                 'Set up nameSpaceManager
                 Dim xmlNameSpaceManager As New XmlNamespaceManager(xmlNameTable)
 
-                Dim flgCnditionalFormat = False
+                Dim flgConditionalFormat = False
 
 
                 clsXml.AddNamespace(xmlNameSpaceManager)
@@ -62,7 +62,7 @@ Public Class Q4_32
                         ' The check passes if any conditionalFormatting element has sqref exactly
                         ' "E4:E15".
                         If xpathConditionalFormattings(cfCount).Attributes("sqref").Value = "E4:E15" Then
-                            flgCnditionalFormat = True
+                            flgConditionalFormat = True
                         End If
 
                         If xpathConditionalFormattings(cfCount).ChildNodes(0).Attributes("type").Value = "aboveAverage" Then
@@ -70,7 +70,7 @@ Public Class Q4_32
                     Next
                 End If
 
-                res.AddResult(flgCnditionalFormat)
+                res.AddResult(flgConditionalFormat)
 
             Else
                 res.AddResult(False)

@@ -29,7 +29,7 @@ Public Class Q4_34
 
             AddNamespaceManager(xmlNameSpaceManager)
 
-            Dim tmpSheetName As String
+            Dim tmpSheetXmlPath As String
 
             Dim xpathFilters As XmlNodeList
             Dim xpathFilterColumn As XmlNodeList
@@ -41,14 +41,14 @@ Public Class Q4_34
 
                 Return False
             End If
-            tmpSheetName = GetSheetXmlPath(tmpPath, "商品一覧")
+            tmpSheetXmlPath = GetSheetXmlPath(tmpPath, "商品一覧")
 
             ' A table keeps its autofilter in its own table part, so table1.xml is tried before
             ' the sheet part. If neither file exists, the document stays empty and marking fails.
             If IO.File.Exists(IO.Path.Combine(tmpPath, "xl", "tables", "table1.xml")) Then
                 xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(tmpPath, "xl", "tables", "table1.xml")))
-            ElseIf IO.File.Exists(IO.Path.Combine(tmpPath, "xl", tmpSheetName)) Then
-                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(tmpPath, "xl", tmpSheetName)))
+            ElseIf IO.File.Exists(IO.Path.Combine(tmpPath, "xl", tmpSheetXmlPath)) Then
+                xmlDocument.LoadXml(My.Computer.FileSystem.ReadAllText(IO.Path.Combine(tmpPath, "xl", tmpSheetXmlPath)))
 
             End If
 
