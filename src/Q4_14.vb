@@ -49,9 +49,8 @@ Public Class Q4_14
                 End Select
 
                 result.AddResult(System.Text.RegularExpressions.Regex.IsMatch(formu, formulaString))
-                Dim orderNum As Excel.Range = hyousyousha.Range("E4")
                 ' A formula whose result cannot spill fails even when its text matches.
-                result.AddResult(CStr(orderNum.Text) <> "#スピル!")
+                result.AddResult(CStr(hyousyousha.Range("E4").Text) <> "#スピル!")
 
             Else
                 result.AddResult(False)
