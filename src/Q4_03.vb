@@ -63,7 +63,7 @@ Public Class Q4_03
                 objResult.AddResult(CDbl(objWorksheet.Range("B3:E3").Font.Color) = 5193523)
                 objResult.AddResult(CDbl(objWorksheet.Range("B3:E3").Interior.Color) = 15123099)
                 Const LINE_COLOR As Integer = 0
-                Const LINE_WIDTH As Integer = 2
+                Const LINE_WIDTH As Integer = XlBorderWeight.xlThin
                 Const LINE_TYPE As Integer = XlLineStyle.xlLineStyleNone
 
                 ' ----------------------

@@ -46,7 +46,7 @@ Public Class Q4_07
                         ' LINE_TYPE 1 is xlContinuous. Only the outer edges of each row range are
                         ' checked, not the vertical lines between cells.
                         Const LINE_COLOR As Integer = 13998939
-                        Const LINE_TYPE As Integer = 1
+                        Const LINE_TYPE As Integer = XlLineStyle.xlContinuous
 
                         With .Borders
                             For Each iBorder As XlBordersIndex In {XlBordersIndex.xlEdgeTop,
@@ -61,7 +61,7 @@ Public Class Q4_07
                         ' pattern, and for those rows Interior.Color reads 16777215.
                         If iRow = 3 Then
                             objResult.AddResult(CInt(objInterior.Color) = 15123099)
-                            objResult.AddResult(CInt(objInterior.Pattern) = 1)
+                            objResult.AddResult(CInt(objInterior.Pattern) = Constants.xlSolid)
                         Else
                             objResult.AddResult(CInt(objInterior.Color) = 16777215)
                             objResult.AddResult(CInt(objInterior.Pattern) = XlPattern.xlPatternNone)
@@ -72,7 +72,7 @@ Public Class Q4_07
                         Else
                             ' 1 is xlGeneral, so data rows must keep the default horizontal
                             ' alignment.
-                            objResult.AddResult(CInt(.HorizontalAlignment) = 1)
+                            objResult.AddResult(CInt(.HorizontalAlignment) = XlHAlign.xlHAlignGeneral)
                             objResult.AddResult(CInt(.VerticalAlignment) = Constants.xlCenter)
                         End If
                     End With

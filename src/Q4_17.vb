@@ -33,7 +33,7 @@ Public Class Q4_17
                     '縦軸の軸ラベルの文字列を縦書きで表示をすることを確認
                     Dim valueAxis As Excel.Axis = vChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
                     ' The orientation must equal -4128 exactly, and any other setting fails.
-                    result.AddResult(CInt(valueAxis.AxisTitle.Orientation) = -4128)
+                    result.AddResult(CInt(valueAxis.AxisTitle.Orientation) = Excel.XlOrientation.xlHorizontal)
 
                     '縦軸の軸ラベルが「mg」であることを確認
                     If Not IsNothing(valueAxis) Then
