@@ -2,7 +2,6 @@ Option Compare Text
 
 Imports System.Runtime.InteropServices
 Imports Microsoft.Office.Interop.Excel
-Imports MOS365.Excel
 Imports VBIDE = Microsoft.Vbe.Interop
 
 Public Class Q4_03
@@ -25,10 +24,7 @@ Public Class Q4_03
             ' ----------------------
             If iSheetNum > 0 Then
 
-                Dim objWorkbook As Workbook = _Excel.App.ActiveWorkbook
                 Dim objWorksheet As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(iSheetNum)
-
-                Dim objNames As Names = objWorkbook.Names
 
                 ' Formula returns the literal text of a constant cell, so each header must be
                 ' typed exactly as given, not produced by a formula.
@@ -67,7 +63,7 @@ Public Class Q4_03
                 objResult.AddResult(CDbl(objWorksheet.Range("B3:E3").Font.Color) = 5193523)
                 objResult.AddResult(CDbl(objWorksheet.Range("B3:E3").Interior.Color) = 15123099)
                 Const LINE_COLOR As Integer = 0
-                Const LINE_WIDTH As Integer = 2
+                Const LINE_WIDTH As Integer = XlBorderWeight.xlThin
                 Const LINE_TYPE As Integer = XlLineStyle.xlLineStyleNone
 
                 ' ----------------------

@@ -1,7 +1,6 @@
 Option Compare Text
 
 Imports Microsoft.Office.Interop.Excel
-Imports MOS365.Excel
 Imports VBIDE = Microsoft.Vbe.Interop
 
 Public Class Q4_05
@@ -21,7 +20,6 @@ Public Class Q4_05
             ' ----------------------
             If iSheetNum > 0 Then
 
-                Dim objWorkbook As Workbook = _Excel.App.ActiveWorkbook
                 Dim objWorksheet As _Worksheet = _Excel.App.ActiveWorkbook.Sheets(iSheetNum)
                 Dim strArrColumn() As String = {"B", "C", "D", "E", "F", "G", "H"}
                 ' The first shape on the sheet is assumed to be a chart object; if it is not,

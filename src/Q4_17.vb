@@ -17,8 +17,6 @@ Public Class Q4_17
             logger.Info("QE01")
             Dim sheetNumber As Integer = findSheetNumber("改善ポイント")
             If (sheetNumber > 0) Then
-                Dim wBook As Excel.Workbook
-                wBook = _Excel.App.ActiveWorkbook
                 Dim wSheet As Excel.Worksheet
                 wSheet = _Excel.App.ActiveWorkbook.Sheets(sheetNumber)
 
@@ -33,13 +31,13 @@ Public Class Q4_17
 
 
                     '縦軸の軸ラベルの文字列を縦書きで表示をすることを確認
-                    Dim AxisX As Excel.Axis = vChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
+                    Dim valueAxis As Excel.Axis = vChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
                     ' The orientation must equal -4128 exactly, and any other setting fails.
-                    result.AddResult(CInt(AxisX.AxisTitle.Orientation) = -4128)
+                    result.AddResult(CInt(valueAxis.AxisTitle.Orientation) = Excel.XlOrientation.xlHorizontal)
 
                     '縦軸の軸ラベルが「mg」であることを確認
-                    If Not IsNothing(AxisX) Then
-                        Dim axisTitle As String = AxisX.AxisTitle.Text
+                    If Not IsNothing(valueAxis) Then
+                        Dim axisTitle As String = valueAxis.AxisTitle.Text
                         ' String.Equals is ordinal and ignores Option Compare Text, so "mg" must
                         ' match case exactly, unlike the title check.
                         result.AddResult(axisTitle.Equals("mg"))
