@@ -368,7 +368,6 @@ Public Class Q5_19
     Public Overrides Sub AfterProject(isTask As Boolean)
 
         If isTask = False Then
-            Dim initDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim resultDir As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             Dim resultSourceDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
             Dim setFile As String = "mogi5-project4.txt"
@@ -394,7 +393,6 @@ Public Class Q5_19
             logger.Info("QE01")
             Dim sheetNum As Integer = findSheetNumber("利用料")
             If sheetNum > 0 Then
-                Dim book As Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim sheet As Excel._Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(sheetNum), Excel._Worksheet)
 
                 Dim cnt As Integer = 0

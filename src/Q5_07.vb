@@ -18,8 +18,6 @@ Public Class Q5_07 : Inherits Q5Base
             ' Only sheet names are checked, not their order. The first unexpected name fails and
             ' stops the loop.
             Dim desiredNames() As String = {"取扱商品", "第4四半期", "種類別", "京都府", "新潟県", "兵庫県"}
-            Dim wantColorName() As String = {"京都府", "新潟県", "兵庫県"}
-            Dim wantColorNameSp() As String = {"取扱商品", "第4四半期", "種類別"}
 
             Dim wb As Excel.Workbook = _Excel.App.ActiveWorkbook
             ' The count must be exactly 6. Fewer sheets also make Sheets(i + 1) throw, which fails

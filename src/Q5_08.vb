@@ -21,7 +21,6 @@ Public Class Q5_08 : Inherits Q5Base
             If idx > 0 Then
                 Dim wb As Excel.Workbook = _Excel.App.ActiveWorkbook
                 sheet = wb.Sheets(idx)
-                Dim E4 = sheet.Range("E4")
                 Dim sheet_ss As Excel._Worksheet = wb.Sheets(findSheetNumber("売上集計"))
                 Dim myChart As Excel.Chart = CType(sheet_ss.Shapes.Item(1).OLEFormat.Object, Excel.ChartObject).Chart
                 ' If a chart is still active, the selection moves to cell A14 of 売上集計.

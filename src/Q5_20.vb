@@ -65,7 +65,6 @@ Public Class Q5_20
     Public Overrides Sub AfterProject(ByVal isTask As Boolean)
 
         If isTask Then
-            Dim ExamFolder As String = System.IO.Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
             Dim backupFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
             Dim ResultFolderPath As String = Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
             Dim fileName As String = "mogi5-project4.txt"

@@ -12,8 +12,6 @@ Public Class Q5_23
 
             Dim sheetNo As Integer = findSheetNumber("概要")
             If (sheetNo > 0) Then
-                Dim objBook As Microsoft.Office.Interop.Excel.Workbook
-                objBook = _Excel.App.ActiveWorkbook
                 Dim sheet1 As Microsoft.Office.Interop.Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNo)
 
                 ' Only the first shape is inspected, and only when it is a picture.

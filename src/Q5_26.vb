@@ -10,8 +10,6 @@ Public Class Q5_26
 
             Dim sheetNo As Integer = findSheetNumber("8月入会者")
             If (sheetNo > 0) Then
-                Dim objBook As Microsoft.Office.Interop.Excel.Workbook
-                objBook = _Excel.App.ActiveWorkbook
                 Dim sheet1 As Microsoft.Office.Interop.Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNo)
                 ' Only the first table on the sheet is checked, and a sheet with no table fails.
                 If sheet1.ListObjects.Count > 0 Then

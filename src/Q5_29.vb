@@ -32,10 +32,7 @@ Public Class Q5_29
             ' (1) 年度別入会者
             Dim sheetNo As Integer = findSheetNumber("年度別入会者")
             If sheetNo > 0 Then
-                Dim appWorkbook As Microsoft.Office.Interop.Excel.Workbook = _Excel.App.ActiveWorkbook
                 Dim ws As Microsoft.Office.Interop.Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNo)
-
-                Dim rng As Microsoft.Office.Interop.Excel.Range = ws.Range("A4:I10")
 
 
                 ' The chart must be the first shape on the sheet. Another shape type there throws,
