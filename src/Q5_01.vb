@@ -22,15 +22,15 @@ Public Class Q5_01
                 Dim tmpBook As Workbook = _Excel.App.ActiveWorkbook
 
                 Dim tmpSheet As _Worksheet = tmpBook.Sheets(tmpSheetNo)
-                Dim tmpShee2 As _Worksheet = tmpBook.Sheets(findSheetNumber("種類別"))
+                Dim tmpSheet2 As _Worksheet = tmpBook.Sheets(findSheetNumber("種類別"))
                 ' Takes the first shape on 種類別 as a chart. If that sheet has no shapes, this
                 ' throws and marking fails in the catch.
-                Dim tmpchartObject As ChartObject = tmpShee2.Shapes.Item(1).OLEFormat.Object
+                Dim tmpchartObject As ChartObject = tmpSheet2.Shapes.Item(1).OLEFormat.Object
                 Dim cht As Chart = tmpchartObject.Chart
 
                 If (_Excel.App.ActiveChart IsNot Nothing) Then
                     cht.Deselect()
-                    tmpShee2.Range("G2").Select()
+                    tmpSheet2.Range("G2").Select()
                 End If
 
                 ' The form used in D5 sets the form every row must follow; mixing forms fails.
@@ -49,7 +49,7 @@ Public Class Q5_01
                     ' Only the argument is left after the two replacements. For example,
                     ' "=TEXTJOIN("-",1,F5,E5)" leaves "1". Text that is not a number makes CInt
                     ' throw, so marking fails.
-                    Dim tmpDelim As Integer = CInt(CStr(tmpSheet.Range("D5").Formula).Replace("=TEXTJOIN(""-"",", "").Replace(",F5,E5)", ""))
+                    Dim tmpIgnoreEmpty As Integer = CInt(CStr(tmpSheet.Range("D5").Formula).Replace("=TEXTJOIN(""-"",", "").Replace(",F5,E5)", ""))
 
                     For lineNo As Integer = 5 To 30
                         Dim tmpREGEX As String = "=TEXTJOIN\(""-""," & "[1-9][0-9]*" & ",F" & lineNo & ",E" & lineNo & "\)"
@@ -57,7 +57,7 @@ Public Class Q5_01
                         res.AddResult(Regex.IsMatch(CStr(tmpSheet.Range("D" & lineNo).Formula), tmpREGEX))
                         ' Every row must use the same integer as D5. If D5 uses 1, D6 must be
                         ' "=TEXTJOIN("-",1,F6,E6)".
-                        res.AddResult(CStr(tmpSheet.Range("D" & lineNo).Formula).Equals("=TEXTJOIN(""-""," & tmpDelim & ",F" & lineNo & ",E" & lineNo & ")"))
+                        res.AddResult(CStr(tmpSheet.Range("D" & lineNo).Formula).Equals("=TEXTJOIN(""-""," & tmpIgnoreEmpty & ",F" & lineNo & ",E" & lineNo & ")"))
                         If (res.IsRight = False) Then Exit For
                     Next
 

@@ -33,7 +33,7 @@ Public Class Q5_07 : Inherits Q5Base
                 End If
 
                 ' A1:F10の範囲で背景色が白以外のセルを数える
-                Dim rangeWhiteSet As Integer = 0
+                Dim nonWhiteCount As Integer = 0
 
                 Dim cols() As String = {"A", "B", "C", "D", "E", "F"}
                 For j As Integer = 1 To 10
@@ -41,16 +41,16 @@ Public Class Q5_07 : Inherits Q5Base
                         ' 16777215 is white (RGB 255,255,255). This counts the non-white cells
                         ' among the 60 in A1:F10.
                         If CDbl(sheet.Range(cols(k) & CStr(j)).Interior.Color) <> 16777215 Then
-                            rangeWhiteSet += 1
+                            nonWhiteCount += 1
                         End If
                     Next
                 Next
                 Select Case sheetname
                     Case "取扱商品", "第4四半期", "京都府", "新潟県", "兵庫県"
                         ' 種類別 expects 11 non-white cells and every other sheet expects 6.
-                        result.AddResult(rangeWhiteSet = 6)
+                        result.AddResult(nonWhiteCount = 6)
                     Case "種類別"
-                        result.AddResult(rangeWhiteSet = 11)
+                        result.AddResult(nonWhiteCount = 11)
                 End Select
                 Select Case sheetname
                     Case "京都府", "新潟県", "兵庫県"

@@ -85,7 +85,7 @@ Public Class Q5_20
             If (sheetNo > 0) Then
                 Dim sheet1 As Microsoft.Office.Interop.Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNo)
 
-                Dim benefit As String = System.IO.Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
+                Dim ExamFolder As String = System.IO.Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
                 Dim backupFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
                 Dim fileName As String = "mogi5-project4.txt"
 
@@ -93,7 +93,7 @@ Public Class Q5_20
                 If fomExam.ExamEnd = False Then
                     examFilePath = IO.Path.Combine(backupFolderPath, fileName)
                 Else
-                    examFilePath = IO.Path.Combine(benefit, fileName)
+                    examFilePath = IO.Path.Combine(ExamFolder, fileName)
                 End If
 
                 If System.IO.File.Exists(examFilePath) Then

@@ -115,10 +115,10 @@ Public Class Q5_33
                 Dim wsObj As _Worksheet = CType(_Excel.App.ActiveWorkbook.Sheets(sheetNum), _Worksheet)
 
                 'G27セル
-                Dim rangeF9 As Range = wsObj.Range("G27")
+                Dim rangeG27 As Range = wsObj.Range("G27")
                 ' Two formula spellings are accepted. They differ in operand order and in the
                 ' width of the symbols.
-                result.AddResult(CompFormula(CStr(rangeF9.Formula), "＝税率対象合計＊税率") OrElse CompFormula(CStr(rangeF9.Formula), "＝税率*税率対象合計"))
+                result.AddResult(CompFormula(CStr(rangeG27.Formula), "＝税率対象合計＊税率") OrElse CompFormula(CStr(rangeG27.Formula), "＝税率*税率対象合計"))
             Else
                 result.AddResult(False)
             End If
