@@ -45,25 +45,25 @@ Public Class Q5_10 : Inherits Q5Base
                     For i As Integer = 0 To bdg.Length - 1
                         result.AddResult(CInt(bdr.Item(bdg(i)).Color) = 0)
                         ' -4142 is xlNone, so no line style is set on that edge.
-                        result.AddResult(CInt(bdr.Item(bdg(i)).LineStyle) = -4142)
+                        result.AddResult(CInt(bdr.Item(bdg(i)).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
                     Next
 
                     Dim inr As Excel.Interior = nam.Interior
                     ' Excel reports white (16777215) and pattern -4142 (none) for a cell with no
                     ' fill.
                     result.AddResult(CInt(inr.Color) = 16777215)
-                    result.AddResult(CInt(inr.Pattern) = -4142)
+                    result.AddResult(CInt(inr.Pattern) = Excel.XlPattern.xlPatternNone)
 
                     ' The diagonal and inside-line checks run alongside a second check of the four
                     ' edges, so each edge is tested twice.
-                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlDiagonalDown).LineStyle) = -4142)
-                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlDiagonalUp).LineStyle) = -4142)
-                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlEdgeBottom).LineStyle) = -4142)
-                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlEdgeLeft).LineStyle) = -4142)
-                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlEdgeRight).LineStyle) = -4142)
-                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlEdgeTop).LineStyle) = -4142)
-                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlInsideHorizontal).LineStyle) = -4142)
-                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlInsideVertical).LineStyle) = -4142)
+                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlDiagonalDown).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
+                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlDiagonalUp).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
+                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlEdgeBottom).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
+                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlEdgeLeft).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
+                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlEdgeRight).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
+                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlEdgeTop).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
+                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlInsideHorizontal).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
+                    result.AddResult(CInt(nam.Borders.Item(Excel.XlBordersIndex.xlInsideVertical).LineStyle) = Excel.XlLineStyle.xlLineStyleNone)
 
                     ' idx is reused here as the loop counter. The name 作成日 must refer to
                     ' "=売上集計!$F$2", and only the first match is checked. If no such name exists,
