@@ -323,17 +323,17 @@ Public Class Q5_19
 
         If isTask = False Then
             Dim initDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-            Dim resultDir As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim backupDir As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             Dim setFile As String = "mogi5-project4.txt"
             Dim exportFile As String = ""
             ' While the exam runs the file goes into the history backup folder; once it has ended
             ' it goes into the study folder.
             If fomExam.ExamEnd = False Then
-                If Directory.Exists(resultDir) = False Then
-                    Directory.CreateDirectory(resultDir)
+                If Directory.Exists(backupDir) = False Then
+                    Directory.CreateDirectory(backupDir)
                 End If
 
-                exportFile = Path.Combine(resultDir, setFile)
+                exportFile = Path.Combine(backupDir, setFile)
             Else
                 exportFile = Path.Combine(initDir, setFile)
             End If
@@ -368,7 +368,7 @@ Public Class Q5_19
     Public Overrides Sub AfterProject(isTask As Boolean)
 
         If isTask = False Then
-            Dim resultDir As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim backupDir As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
             Dim resultSourceDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
             Dim setFile As String = "mogi5-project4.txt"
             Dim exportFile As String = ""
