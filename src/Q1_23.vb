@@ -32,7 +32,7 @@ Public Class Q1_23
                     For cnt As Integer = 1 To ws.Shapes.Count
                         If ws.Shapes.Item(cnt).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                             ret.AddResult(ws.Shapes.Item(cnt).Visible = True)
-                            Dim chartEx As Excel.Chart = ws.ChartObjects(1).Chart
+                            Dim chartEx As Excel.Chart = CType(ws.ChartObjects(1), Excel.ChartObject).Chart
                             ret.AddResult(chartEx.ChartType = Excel.XlChartType.xlTreemap)
                             ret.AddResult(chartEx.HasTitle)
                             ' The title must be present, and its text must equal this literal

@@ -57,10 +57,10 @@ Public Class Q3_03
                 series = chartOnSheet.SeriesCollection(1)
                 ' The first series must carry six labels, each showing the value at the inside
                 ' end. Any other label count fails the task at once.
-                If series.DataLabels().Count = 6 Then
+                If CType(series.DataLabels(), Excel.DataLabels).Count = 6 Then
                     For i As Integer = 1 To 6
                         Dim dataLabel As Excel.DataLabel
-                        dataLabel = series.DataLabels(i)
+                        dataLabel = CType(series.DataLabels(i), Excel.DataLabel)
                         result.AddResult(CInt(dataLabel.Type) = Excel.XlDataLabelsType.xlDataLabelsShowValue)
                         result.AddResult(dataLabel.Position = Excel.XlDataLabelPosition.xlLabelPositionInsideEnd)
                     Next
@@ -79,11 +79,11 @@ Public Class Q3_03
                 Next
                 Dim series As Excel.Series
                 series = CType(curBook.Sheets(curChartSheet), Excel.Chart).SeriesCollection(1)
-                If series.DataLabels().Count = 6 Then
+                If CType(series.DataLabels(), Excel.DataLabels).Count = 6 Then
 
                     For i As Integer = 1 To 6
                         Dim dataLabel As Excel.DataLabel
-                        dataLabel = series.DataLabels(i)
+                        dataLabel = CType(series.DataLabels(i), Excel.DataLabel)
                         result.AddResult(CInt(dataLabel.Type) = Excel.XlDataLabelsType.xlDataLabelsShowValue)
                         result.AddResult(dataLabel.Position = Excel.XlDataLabelPosition.xlLabelPositionInsideEnd)
                     Next

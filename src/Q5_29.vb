@@ -60,16 +60,17 @@ Public Class Q5_29
                 Dim axis As Microsoft.Office.Interop.Excel.Axis = chart.Axes(Microsoft.Office.Interop.Excel.XlAxisType.xlValue, Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary)
                 result.AddResult(axis.HasMajorGridlines)
                 ' ⑦シート全体のデータの値の大きさを確認できるようにする。
-                result.AddResult(clsExcelQuest.CompFormula(chart.SeriesCollection(1).Formula, "=SERIES(年度別入会者!$A$5,年度別入会者!$B$4:$I$4,年度別入会者!$B$5:$I$5,1)"))
-                result.AddResult(clsExcelQuest.CompFormula(chart.SeriesCollection(2).Formula, "=SERIES(年度別入会者!$A$6,年度別入会者!$B$4:$I$4,年度別入会者!$B$6:$I$6,2)"))
-                result.AddResult(clsExcelQuest.CompFormula(chart.SeriesCollection(3).Formula, "=SERIES(年度別入会者!$A$7,年度別入会者!$B$4:$I$4,年度別入会者!$B$7:$I$7,3)"))
-                result.AddResult(clsExcelQuest.CompFormula(chart.SeriesCollection(4).Formula, "=SERIES(年度別入会者!$A$8,年度別入会者!$B$4:$I$4,年度別入会者!$B$8:$I$8,4)"))
-                result.AddResult(clsExcelQuest.CompFormula(chart.SeriesCollection(5).Formula, "=SERIES(年度別入会者!$A$9,年度別入会者!$B$4:$I$4,年度別入会者!$B$9:$I$9,5)"))
-                result.AddResult(clsExcelQuest.CompFormula(chart.SeriesCollection(6).Formula, "=SERIES(年度別入会者!$A$10,年度別入会者!$B$4:$I$4,年度別入会者!$B$10:$I$10,6)"))
+                result.AddResult(clsExcelQuest.CompFormula(CType(chart.SeriesCollection(1), Microsoft.Office.Interop.Excel.Series).Formula, "=SERIES(年度別入会者!$A$5,年度別入会者!$B$4:$I$4,年度別入会者!$B$5:$I$5,1)"))
+                result.AddResult(clsExcelQuest.CompFormula(CType(chart.SeriesCollection(2), Microsoft.Office.Interop.Excel.Series).Formula, "=SERIES(年度別入会者!$A$6,年度別入会者!$B$4:$I$4,年度別入会者!$B$6:$I$6,2)"))
+                result.AddResult(clsExcelQuest.CompFormula(CType(chart.SeriesCollection(3), Microsoft.Office.Interop.Excel.Series).Formula, "=SERIES(年度別入会者!$A$7,年度別入会者!$B$4:$I$4,年度別入会者!$B$7:$I$7,3)"))
+                result.AddResult(clsExcelQuest.CompFormula(CType(chart.SeriesCollection(4), Microsoft.Office.Interop.Excel.Series).Formula, "=SERIES(年度別入会者!$A$8,年度別入会者!$B$4:$I$4,年度別入会者!$B$8:$I$8,4)"))
+                result.AddResult(clsExcelQuest.CompFormula(CType(chart.SeriesCollection(5), Microsoft.Office.Interop.Excel.Series).Formula, "=SERIES(年度別入会者!$A$9,年度別入会者!$B$4:$I$4,年度別入会者!$B$9:$I$9,5)"))
+                result.AddResult(clsExcelQuest.CompFormula(CType(chart.SeriesCollection(6), Microsoft.Office.Interop.Excel.Series).Formula, "=SERIES(年度別入会者!$A$10,年度別入会者!$B$4:$I$4,年度別入会者!$B$10:$I$10,6)"))
 
                 'xmlを展開
                 Dim xml1 As New Xml.XmlDocument
-                Dim manager As Xml.XmlNamespaceManager = New Xml.XmlNamespaceManager(xml1.NameTable)
+                Dim nt As Xml.XmlNameTable = xml1.NameTable
+                Dim manager As Xml.XmlNamespaceManager = New Xml.XmlNamespaceManager(nt)
                 clsXml.AddNamespace(manager)
 
                 ' The returned path is the folder the workbook package was written to.
