@@ -191,7 +191,7 @@ Public Class Q1_03
                             ' katakana.
                             result.AddResult(WS.Shapes.Item(i).AlternativeText = "課題提出状況のグラフ" OrElse WS.Shapes.Item(i).AlternativeText = "課題提出状況のｸﾞﾗﾌ")
                             result.AddResult(chart.ChartTitle.Text = "課題提出状況")
-                            result.AddResult(chart.ChartType = 57)
+                            result.AddResult(chart.ChartType = Excel.XlChartType.xlBarClustered)
                             ' ChartStyle comes back as an Object, so it is converted before
                             ' comparing.
                             result.AddResult(CDbl(chart.ChartStyle) = 219)

@@ -28,7 +28,7 @@ Public Class Q1_28
 
                     ' The rule must apply to exactly G4:G44, not to a larger or smaller range.
                     ret.AddResult(ic.AppliesTo.Address = "$G$4:$G$44")
-                    ret.AddResult(ic.Type = 6)
+                    ret.AddResult(ic.Type = Excel.XlFormatConditionType.xlIconSets)
                     ret.AddResult(icSet.ID = Excel.XlIconSet.xl3Flags)
 
                     Dim array = {"B", "C", "D", "E", "F"}

@@ -32,7 +32,7 @@ Public Class Q3_27
                     If ws.Shapes.Item(1).Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
 
                         ' Visible is an MsoTriState, and -1 is msoTrue.
-                        res.AddResult(CType(ws.Shapes.Item(1).Visible, Integer) = -1)
+                        res.AddResult(CType(ws.Shapes.Item(1).Visible, Integer) = MsoTriState.msoTrue)
 
                         Dim targetChart As Chart = CType(ws.Shapes.Item(1).OLEFormat.Object, ChartObject).Chart
 

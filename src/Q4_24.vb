@@ -37,8 +37,8 @@ Public Class Q4_24
 
                         'グラフのタイトルが「地区別集計」であることを確認
                         result.AddResult(vChart.ChartTitle.Text = "地区別集計")
-                        ' The chart type and style must equal these numeric values exactly.
-                        result.AddResult(vChart.ChartType = 52)
+                        ' The chart type and style must equal these values exactly.
+                        result.AddResult(vChart.ChartType = Excel.XlChartType.xlColumnStacked)
 
                         'スタイル 34が適用されていることを確認
                         result.AddResult(CDbl(vChart.ChartStyle) = 297)

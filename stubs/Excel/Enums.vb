@@ -56,7 +56,9 @@ Namespace Microsoft.Office.Interop.Excel
         xlLine = 4
         xlPie = 5
         xlColumnClustered = 51
+        xlColumnStacked = 52
         xl3DColumnClustered = 54
+        xlBarClustered = 57
         xlBarStacked = 58
         xlBarStacked100 = 59
         xl3DBarStacked = 61
@@ -94,6 +96,7 @@ Namespace Microsoft.Office.Interop.Excel
     Public Enum XlFormatConditionType
         xlCellValue = 1
         xlExpression = 2
+        xlIconSets = 6
     End Enum
 
     Public Enum XlHAlign
