@@ -16,7 +16,7 @@ Public Class Q1Base
     ''' the registry. The timestamped settingBackup folder is only created here.
     ''' </summary>
     Public Overrides Sub BeforeProject(ByVal isTask As Boolean)
-        Dim folder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "settingBackup", GetBackupTime())
+        Dim folder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "settingBackup", GetBackupTime())
         If IO.Directory.Exists(folder) = False Then
             IO.Directory.CreateDirectory(folder)
         End If

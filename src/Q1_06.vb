@@ -20,7 +20,7 @@ Public Class Q1_06
                         Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
                         clsMos._StudyDocumentsFolderName,
                         clsMos._StudyFolderName)
-            Dim strBackFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim strBackFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
             Dim strPath1 As String = System.IO.Path.Combine(strStudyFolder, "イギリス語学留学.pdf")
             Dim strPath2 As String = System.IO.Path.Combine(strBackFolder, "イギリス語学留学.pdf")
@@ -52,7 +52,7 @@ Public Class Q1_06
                         Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
                         clsMos._StudyDocumentsFolderName,
                         clsMos._StudyFolderName)
-            Dim strBackFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim strBackFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
             Dim strPath1 As String = System.IO.Path.Combine(strStudyFolder, "イギリス語学留学.pdf")
             Dim strPath2 As String = System.IO.Path.Combine(strBackFolder, "イギリス語学留学.pdf")
@@ -88,7 +88,7 @@ Public Class Q1_06
                     Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
                     clsMos._StudyDocumentsFolderName,
                     clsMos._StudyFolderName)
-        Dim strBackFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim strBackFolder As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
         ' Office is closed before the four PDFs are deleted from both the study and backup
         ' folders. Each delete runs only if that file exists.

@@ -21,7 +21,7 @@ Public Class Q1_09
             Return
         End If
         Dim dir_path As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-        Dim backupPath As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupPath As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim pdfPath As String = System.IO.Path.Combine(dir_path, "イギリス語学留学.pdf")
         Dim backupPdfPath As String = System.IO.Path.Combine(backupPath, "イギリス語学留学.pdf")
         ' Both spellings are handled in every step, because either may be produced when the file
@@ -50,7 +50,7 @@ Public Class Q1_09
         Next
 
         Dim dir_path As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-        Dim backupPath As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupPath As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         ' Only quests 6 to 9, inclusive, move the PDF.
         If Me._ExamQuest.QuestNo >= 6 And Me._ExamQuest.QuestNo <= 9 Then
             Dim pdfPath As String = System.IO.Path.Combine(dir_path, "イギリス語学留学.pdf")
@@ -87,7 +87,7 @@ Public Class Q1_09
     ''' </summary>
     Public Overrides Sub AfterClose()
         Dim dir_path As String = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-        Dim backupPath As String = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupPath As String = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Call _App.CloseOffice(False)
         MyBase.AfterClose()
         Dim pdfPath As String = System.IO.Path.Combine(dir_path, "イギリス語学留学.pdf")

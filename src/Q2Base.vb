@@ -8,7 +8,7 @@ Public Class Q2Base
 	Public Overrides Sub BeforeProject(isTask As Boolean)
 
 		' Settings backups go in a folder named by backup time under the history folder.
-		Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "settingBackup", GetBackupTime())
+		Dim backupFolder As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "settingBackup", GetBackupTime())
 		If Not Directory.Exists(backupFolder) Then
 			Directory.CreateDirectory(backupFolder)
 		End If

@@ -5,7 +5,7 @@ Public Class Q3Base
     Private _fomStartMenu As fomStartMenu = fomStartMenu
     Private _TmpInternetExplorerTypedUrls As New clsOfficeQuest.InternetExplorerTypedURLs
     Public Overrides Sub BeforeProject(isTask As Boolean)
-        Dim newFolder As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "settingBackup", GetBackupTime())
+        Dim newFolder As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "settingBackup", GetBackupTime())
         If Not Directory.Exists(newFolder) Then
             Directory.CreateDirectory(newFolder)
         End If

@@ -19,7 +19,7 @@ Public Class Q4Base
     Public Overrides Sub BeforeProject(isTask As Boolean)
         ' A time-stamped backup folder under settingBackup is created if missing. The base
         ' BeforeProject is not called.
-        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "settingBackup", GetBackupTime)
+        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "settingBackup", GetBackupTime)
         If Not IO.Directory.Exists(backupFolder) Then
             IO.Directory.CreateDirectory(backupFolder)
         End If

@@ -323,7 +323,7 @@ Public Class Q5_19
 
         If isTask = False Then
             Dim initDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-            Dim backupDir As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim backupDir As String = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
             Dim setFile As String = "mogi5-project4.txt"
             Dim exportFile As String = ""
             ' While the exam runs the file goes into the history backup folder; once it has ended
@@ -368,7 +368,7 @@ Public Class Q5_19
     Public Overrides Sub AfterProject(isTask As Boolean)
 
         If isTask = False Then
-            Dim backupDir As String = Path.Combine(clsMosBase.GetHistoyFolderPath, "backup")
+            Dim backupDir As String = Path.Combine(clsMosBase.GetHistoryFolderPath, "backup")
             Dim resultSourceDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
             Dim setFile As String = "mogi5-project4.txt"
             Dim exportFile As String = ""

@@ -12,7 +12,7 @@ Public Class Q5Base
 
         ' Each backup time gets its own folder under the history folder's settingBackup. The
         ' folder is created only when it is missing.
-        Dim tmpPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "settingBackup", GetBackupTime)
+        Dim tmpPath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "settingBackup", GetBackupTime)
         If (IO.Directory.Exists(tmpPath) = False) Then
             IO.Directory.CreateDirectory(tmpPath)
         End If

@@ -22,7 +22,7 @@ Public Class Q5_20
 
         If isTask Then
             Dim ExamFolder As String = System.IO.Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-            Dim backupFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim backupFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
             Dim fileName As String = "mogi5-project4.txt"
 
             Dim examFilePath As String = ""
@@ -65,7 +65,7 @@ Public Class Q5_20
     Public Overrides Sub AfterProject(ByVal isTask As Boolean)
 
         If isTask Then
-            Dim backupFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim backupFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
             Dim ResultFolderPath As String = Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, "Result")
             Dim fileName As String = "mogi5-project4.txt"
 
@@ -86,7 +86,7 @@ Public Class Q5_20
                 Dim sheet1 As Microsoft.Office.Interop.Excel._Worksheet = _Excel.App.ActiveWorkbook.Sheets(sheetNo)
 
                 Dim ExamFolder As String = System.IO.Path.Combine(Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-                Dim backupFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+                Dim backupFolderPath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
                 Dim fileName As String = "mogi5-project4.txt"
 
                 Dim examFilePath As String = ""

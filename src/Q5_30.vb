@@ -21,7 +21,7 @@ Public Class Q5_30
             Dim filePath As String = IO.Path.Combine(studyDocumentPath, "顧客.csv")
             clsCommon.CopyFile(IO.Path.Combine(resourceFolder, "顧客.csv"), filePath)
 
-            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
             Dim filePath1 As String = IO.Path.Combine(studyDocumentPath, "請求書.pdf")
             Dim filePathB As String = IO.Path.Combine(backupFolder, "請求書.pdf")
             If IO.File.Exists(filePathB) Then
@@ -43,7 +43,7 @@ Public Class Q5_30
             Next
 
             Dim studyDocumentPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
             ' Excel を閉じる
             _App.CloseOffice(False)
@@ -81,7 +81,7 @@ Public Class Q5_30
     Public Overrides Sub AfterClose()
 
         Dim studyDocumentPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
         ' Excel を閉じる
         _App.CloseOffice(False)

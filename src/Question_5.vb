@@ -193,7 +193,7 @@ Public Class Q5_35
     Public Overrides Sub BeforeProject(isTask As Boolean)
         If isTask Then
             Dim StudyCurrentFolderPath As String = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
             Dim targetPath As String = IO.Path.Combine(StudyCurrentFolderPath, "請求書.pdf")
             Dim backupPath As String = IO.Path.Combine(backupFolder, "請求書.pdf")
 
@@ -212,7 +212,7 @@ Public Class Q5_35
             Next
 
             Dim StudyCurrentFolderPath As String = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+            Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
             ' Runs only for question numbers 30 to 35 inclusive.
             If (_ExamQuest.QuestNo >= 30 And _ExamQuest.QuestNo <= 35) Then
                 'PDFファイルがあればバックアップする
@@ -233,7 +233,7 @@ Public Class Q5_35
     End Sub
     Public Overrides Sub AfterClose()
         Dim StudyCurrentFolderPath As String = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
-        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim backupFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
         ' Office is closed before the files are deleted.
         _App.CloseOffice(False)

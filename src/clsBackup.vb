@@ -23,7 +23,7 @@ Imports System.Xml
 Public Class clsBackup
 
     '* バックアップファイルパス
-    Private Shared _FilePath As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath, "backup.xml")
+    Private Shared _FilePath As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath, "backup.xml")
 
     '* XMLドキュメント
     Private xmlDoc As XmlDocument = Nothing

@@ -87,7 +87,7 @@ Public Class clsCommon
         End Using
     End Function
 
-    Public Shared Sub ClipboadClear()
+    Public Shared Sub ClipboardClear()
         Try
             Clipboard.Clear()
         Catch ex As Exception

@@ -14,7 +14,7 @@ Public Class clsExam
 
     ''' <summary>
     ''' 試験を読み込む。99はランダム試験：試験1～5のプロジェクトを丸ごと
-    ''' clsMos._RamdomQuestPatterns のどれか（問題数→プロジェクト数）に合わせて選ぶ。
+    ''' clsMos._RandomQuestPatterns のどれか（問題数→プロジェクト数）に合わせて選ぶ。
     ''' </summary>
     ''' <returns>成功の場合True</returns>
     Public Function Load(ByVal examNo As Short) As Boolean
@@ -30,7 +30,7 @@ Public Class clsExam
                 For idx As Short = 1 To clsMosBase.ExamQty
                     all.AddRange(_LoadContainers(idx))
                 Next
-                Dim pattern As Dictionary(Of Integer, Integer) = clsMos._RamdomQuestPatterns(_Random.Next(clsMos._RamdomQuestPatterns.Count))
+                Dim pattern As Dictionary(Of Integer, Integer) = clsMos._RandomQuestPatterns(_Random.Next(clsMos._RandomQuestPatterns.Count))
                 _Containers = New List(Of clsExamQuestContainer)
                 For Each kv As KeyValuePair(Of Integer, Integer) In pattern
                     _Containers.AddRange(all.Where(Function(c) c.Quests.Count = kv.Key).OrderBy(Function(c) _Random.Next()).Take(kv.Value))

@@ -1046,7 +1046,7 @@ Public MustInherit Class clsExcelQuest
 
         ' The first task to close finds the user's toolbar style still saved: it keeps the exam's
         ' style in the study folder, puts the user's back and deletes the user's files.
-        Dim historyFolder As String = IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim historyFolder As String = IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
         Dim userFile As String = IO.Path.Combine(historyFolder, "user_regiq3.txt")
         Dim userFile2 As String = IO.Path.Combine(historyFolder, "user_regiq3-2.txt")
         If IO.File.Exists(userFile) Then
@@ -1152,7 +1152,7 @@ Public MustInherit Class clsExcelQuest
                                             Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory),
                                             clsMos._StudyDocumentsFolderName, clsMos._StudyFolderName)
         '履歴退避先（ユーザー設定を保存または復元先）
-        Dim historyFolderPath = System.IO.Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")
+        Dim historyFolderPath = System.IO.Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")
 
         Dim tmpExamFileName As String = "regiq3.txt"
         Dim tmpExamFileName2 As String = "regiq3-2.txt"

@@ -98,7 +98,7 @@ Public Class clsExcelWindow
     Public Overrides Function CloseFile() As Boolean
         Dim result As Boolean = True
         Try
-            clsCommon.ClipboadClear()
+            clsCommon.ClipboardClear()
             If _Excel Is Nothing Then Return True
             Dim cnt = _Excel.Workbooks.Count
             ' Always item 1, because each close shifts the remaining workbooks down. Indexing by

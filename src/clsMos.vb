@@ -115,7 +115,7 @@ Public Class clsMos
     ''' <summary>
     ''' ランダムの問題選択パターン(ver.3)
     ''' </summary>
-    Public Shared ReadOnly _RamdomQuestPatterns As List(Of Dictionary(Of Integer, Integer)) =
+    Public Shared ReadOnly _RandomQuestPatterns As List(Of Dictionary(Of Integer, Integer)) =
         New List(Of Dictionary(Of Integer, Integer)) From {
             New Dictionary(Of Integer, Integer) From {{4, 2}, {5, 3}, {6, 2}},
             New Dictionary(Of Integer, Integer) From {{5, 2}, {6, 3}, {7, 1}}
@@ -124,7 +124,7 @@ Public Class clsMos
     ''' <summary>
     ''' ランダムの問題選択パターン(Must)
     ''' </summary>
-    Public Shared ReadOnly _RamdomMustSelectQuestPatterns As New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Integer))))
+    Public Shared ReadOnly _RandomMustSelectQuestPatterns As New List(Of Tuple(Of Integer, List(Of Tuple(Of Integer, Integer))))
 
     ''' <summary>
     ''' 標準キーワード辞書

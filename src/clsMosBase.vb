@@ -22,7 +22,7 @@ Public MustInherit Class clsMosBase
     ''' Creates the history folder under the roaming application data on first use, so callers can
     ''' write to the returned path straight away.
     ''' </summary>
-    Public Shared Function GetHistoyFolderPath() As String
+    Public Shared Function GetHistoryFolderPath() As String
         Dim folder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), clsMos.HistoryFolderName)
         If IO.Directory.Exists(folder) = False Then
             IO.Directory.CreateDirectory(folder)
@@ -80,7 +80,7 @@ Public MustInherit Class clsMosBase
         Return System.String.Format("{0}-{1}-{2}.bk", startDateStr, examNo, categoryNo)
     End Function
     Public Shared Function ExamTempFolderPath(examNo As Short, questNo As Short) As String
-        Dim tempFolderPath As String = IO.Path.Combine(GetHistoyFolderPath, "temp")
+        Dim tempFolderPath As String = IO.Path.Combine(GetHistoryFolderPath, "temp")
         ' Example: examNo 2, questNo 5 gives <history>\temp\2-05. Only the history folder is
         ' created; temp and the subfolder are not.
         Return IO.Path.Combine(tempFolderPath, String.Format("{0}-{1:D2}", examNo, questNo))

@@ -32,7 +32,7 @@ Public Class ExamModelTests
         Assert.True(exam.IsRandom)
         Dim containers = exam.GetContainerList()
         Dim sizes = containers.GroupBy(Function(c) c.Quests.Count).ToDictionary(Function(g) g.Key, Function(g) g.Count())
-        Assert.Contains(clsMos._RamdomQuestPatterns, Function(p) p.Count = sizes.Count AndAlso p.All(Function(kv) sizes.ContainsKey(kv.Key) AndAlso sizes(kv.Key) = kv.Value))
+        Assert.Contains(clsMos._RandomQuestPatterns, Function(p) p.Count = sizes.Count AndAlso p.All(Function(kv) sizes.ContainsKey(kv.Key) AndAlso sizes(kv.Key) = kv.Value))
         Assert.Equal(35, exam.Quests.Count)
         Assert.Equal(exam.Quests, containers.SelectMany(Function(c) c.Quests))
         Assert.All(exam.Quests, Sub(q) Assert.NotEqual("", q.Text))

@@ -8,7 +8,7 @@ Public Class MarkingExam5Tests
 
     ' TestHelpers first, so that the history folder is in the tests' own application data folder.
     Private Shared ReadOnly _Home As String = Home
-    Private Shared ReadOnly WidthFile As String = Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup", "mogi5-project4.txt")
+    Private Shared ReadOnly WidthFile As String = Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup", "mogi5-project4.txt")
 
     Private Shared Sub DeleteFile(ByVal file As String)
         If IO.File.Exists(file) Then IO.File.Delete(file)

@@ -14,7 +14,7 @@ Public Class SettingsTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(_Study, True)
-        For Each folder As String In {_TemplatesFolder, Path.Combine(clsMosBase.GetHistoyFolderPath(), "backup")}
+        For Each folder As String In {_TemplatesFolder, Path.Combine(clsMosBase.GetHistoryFolderPath(), "backup")}
             If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Next
         _ClearRegistry()
